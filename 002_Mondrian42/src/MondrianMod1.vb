@@ -856,6 +856,10 @@ FinishSub:
         LTfloodtally = 0
 
         MSOMdepth = -0.3
+        'Initial nutrient amount in hydrologic pool, per m2 times grid area
+        RNP(1) = ParaValue(331) * GridArea  'This is NH4
+        ' Initial water-pool N per unit area scaled to the whole grid.
+        RNP(2) = ParaValue(332) * GridArea  'This is NO3
 
         ' The active zone may not extend below the MSOM bottom.
         If AZdepth < MSOMdepth Then AZdepth = MSOMdepth  'MFM pvr4 bug ck
@@ -959,6 +963,7 @@ FinishSub:
                 Input(25, FlushProp(iyr, iday))
             Next iday
         Next iyr
+        FileClose(25)
 
         Dim lototaln As Short
 
@@ -1233,11 +1238,6 @@ FinishSub:
         GCPinit(9) = ParaValue(329) 'MUCK total conservative C & N values: GCP9+10
         GCPinit(10) = ParaValue(330)
 
-        'Initial nutrient amount in hydrologic pool, per m2 times grid area
-        RNP(1) = ParaValue(331) * GridArea  'This is NH4
-        ' Initial water-pool N per unit area scaled to the whole grid.
-        RNP(2) = ParaValue(332) * GridArea  'This is NO3
-
         '*** Define miscellaneous parameters (X) with floats:
         FlushPropMult = ParaValue(351)
         DetExpProp = ParaValue(352)
@@ -1397,6 +1397,8 @@ FinishSub:
         For ispp = 1 To 5
             PropBGCNneedAnnTot(ispp) = 0
             PropBGCNneedAnnNum(ispp) = 0
+            RGRLgtModSum(ispp) = 0
+            RGRLgtModNum(ispp) = 0
         Next ispp
 
         '*** set specific variables equal to zero for next year
@@ -2040,6 +2042,111 @@ FinishSub:
             PIP(ispp, iindp, 4) = PIP(ispp, iindp, 4) - NAGtoNew
             PIP(ispp, iind, 4) = PIP(ispp, iind, 4) + NAGtoNew
         End If
+
+    End Sub
+
+    '*** Aboveground Plant Growth
+    Private Sub AGPlantGrowth(ByVal iday As Short)
+        'Grows each live AG stem at relGrate, reduced by light competition (LgtComp) and limited
+        'by the N its rhizome can send up. CallocBGprop of the new C goes to the rhizome.
+        'The new C is fixed from the air, so it enters the C mass balance here.
+        Dim ispp As Short
+        Dim iind As Short
+        Dim jspp As Short
+        Dim jind As Short
+        Dim iloc As Short
+        Dim jloc As Short
+        Dim LgtMod As Single
+        Dim BioAbove As Single
+        Dim GrowC As Single
+        Dim AGgrowC As Single
+        Dim BGallocC As Single
+        Dim AGgrowN As Single
+        Dim BGNavail As Single
+        Dim CfixedDay As Single
+
+        'Heights first, so stems established today are seen at their height.
+        For ispp = 1 To 5
+            For iind = 1 To iindmax(ispp)
+                If PIP(ispp, iind, 1) > 0 Then AGHeightCalc(ispp, iind)
+            Next iind
+        Next ispp
+
+        CfixedDay = 0
+        For ispp = 1 To 5
+            For iind = 1 To iindmax(ispp)
+                If PIP(ispp, iind, 1) > 0 And PIP(ispp, iind, 3) > 0 Then
+
+                    '*** Light modifier from the biomass of taller stems in the same grid cell.
+                    LgtMod = 1
+                    If LgtComp = True And Phgt(ispp, iind) < LgtEHeight(ispp) Then
+                        iloc = Int(pil(ispp, iind, 1) / s) + 1
+                        jloc = Int(pil(ispp, iind, 2) / s) + 1
+                        BioAbove = 0
+                        For jspp = 1 To 5
+                            For jind = 1 To iindmax(jspp)
+                                If PIP(jspp, jind, 1) > 0 And Phgt(jspp, jind) > Phgt(ispp, iind) Then
+                                    If Int(pil(jspp, jind, 1) / s) + 1 = iloc And Int(pil(jspp, jind, 2) / s) + 1 = jloc Then
+                                        BioAbove = BioAbove + (PIP(jspp, jind, 1) + PIP(jspp, jind, 6)) / cconcTissue
+                                    End If
+                                End If
+                            Next jind
+                        Next jspp
+                        BioAbove = BioAbove / (s ^ 2)  'g biomass/m2 above this stem
+                        If BioAbove >= BioFullShade(ispp) Then
+                            LgtMod = 0
+                        Else
+                            LgtMod = LgtExtCurveA(ispp) + LgtExtCurveB(ispp) * Math.Exp(-LgtExtCurveC(ispp) * BioAbove)
+                            If LgtMod > 1 Then LgtMod = 1
+                            If LgtMod < 0 Then LgtMod = 0
+                        End If
+                    End If
+                    RGRLgtModSum(ispp) += LgtMod
+                    RGRLgtModNum(ispp) += 1
+
+                    '*** Potential growth, split between AG tissue and rhizome, each up to its maximum.
+                    GrowC = PIP(ispp, iind, 1) * relGrate(ispp) * LgtMod
+                    AGgrowC = GrowC * (1 - CallocBGprop(ispp))
+                    BGallocC = GrowC * CallocBGprop(ispp)
+                    If AGgrowC > maxPlantAGC(ispp) - PIP(ispp, iind, 1) Then AGgrowC = maxPlantAGC(ispp) - PIP(ispp, iind, 1)
+                    If AGgrowC < 0 Then AGgrowC = 0
+                    If BGallocC > maxPlantBGC(ispp) - PIP(ispp, iind, 3) Then BGallocC = maxPlantBGC(ispp) - PIP(ispp, iind, 3)
+                    If BGallocC < 0 Then BGallocC = 0
+
+                    '*** N for new AG tissue comes from the rhizome N above what its own C holds.
+                    AGgrowN = AGgrowC / initAGCNrat(ispp)
+                    BGNavail = PIP(ispp, iind, 4) - PIP(ispp, iind, 3) / initBGCNrat(ispp)
+                    If BGNavail < 0 Then BGNavail = 0
+                    If AGgrowN > BGNavail Then
+                        'AG growth limited because not enough N is in the BG part to send up.
+                        LFASpp(ispp, 5) += 1
+                        If AGgrowN > 0 Then
+                            BGallocC = BGallocC * BGNavail / AGgrowN
+                            AGgrowC = AGgrowC * BGNavail / AGgrowN
+                        End If
+                        AGgrowN = BGNavail
+                    End If
+
+                    PIP(ispp, iind, 1) = PIP(ispp, iind, 1) + AGgrowC
+                    PIP(ispp, iind, 2) = PIP(ispp, iind, 2) + AGgrowN
+                    PIP(ispp, iind, 4) = PIP(ispp, iind, 4) - AGgrowN
+                    PIP(ispp, iind, 3) = PIP(ispp, iind, 3) + BGallocC
+                    AGHeightCalc(ispp, iind)
+
+                    '*** Tally NPP per m2 of grid.
+                    CNPPDaySpp(ispp) += (AGgrowC + BGallocC) / GridArea
+                    CNPPYrSpp(ispp) += (AGgrowC + BGallocC) / GridArea
+                    CANPPYrSpp(ispp) += AGgrowC / GridArea
+                    CNPPYr += (AGgrowC + BGallocC) / GridArea
+                    CAGgrowthYr += AGgrowC / GridArea
+                    CBGallocYr += BGallocC / GridArea
+                    CfixedDay = CfixedDay + AGgrowC + BGallocC
+                End If
+            Next iind
+        Next ispp
+
+        'Photosynthetic C enters the ecosystem.
+        EcosCinout = EcosCinout + CfixedDay
 
     End Sub
 
@@ -3477,16 +3584,16 @@ FinishSub:
             Next i
             If PrintSuppress = False Then
                 OutputComments(15) = "This output file emphasizes detailed results for species 1, primarily for model testing."
-                For i = 1 To 13
+                For i = 1 To 16
                     PrintLine(13, OutputComments(i))
                 Next i
                 OutputComments(15) = "Genet and ramet info for all individuals with belowground tissue, at end of model run. "
-                For i = 1 To 13
+                For i = 1 To 16
                     PrintLine(15, OutputComments(i))
                 Next i
                 'mfmod10p15.
                 OutputComments(15) = "Results of Logical Flow Analysis by Species, each year. "
-                For i = 1 To 13
+                For i = 1 To 16
                     PrintLine(16, OutputComments(i))
                 Next i
             End If

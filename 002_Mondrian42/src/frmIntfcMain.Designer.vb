@@ -64,6 +64,7 @@ Partial Class frmIntfcMain
         '
         'CmdRunBegin
         '
+        Me.CmdRunBegin.Enabled = False
         Me.CmdRunBegin.Font = New System.Drawing.Font("Microsoft Sans Serif", 8.25!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
         Me.CmdRunBegin.Location = New System.Drawing.Point(281, 500)
         Me.CmdRunBegin.Name = "CmdRunBegin"

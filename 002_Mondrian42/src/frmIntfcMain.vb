@@ -99,9 +99,14 @@ Public Class frmIntfcMain
         ' For example, "C:\Models\Mondrian42\Output" gives
         ' "C:\Models\Mondrian42\Output\MondrianResultsBGC.txt".
         outfile11 = outputfolder & "\MondrianResultsBGC.txt"
+#If MONDRIAN43 Then
+        ' Mondrian43 writes files 11, 15, 16 and 17 only.
+        outfile17 = outputfolder & "\MondrianResultsBrVis.txt"
+#Else
         outfile12 = outputfolder & "\MondrianResultsSpp.txt"
         outfile13 = outputfolder & "\MondrianResultsSp1.txt"
         outfile14 = outputfolder & "\MondrianResultsSp1Day.txt"
+#End If
         outfile15 = outputfolder & "\MondrianResultsPGR.txt"
         outfile16 = outputfolder & "\MondrianResultsLFASpp.txt"
     End Sub
