@@ -277,7 +277,7 @@ Partial Module MondrianMod1
     Private PropBGCNneedAnnTot(5) As Single     ' Annual sum of the proportion of BG C needed for AG stem establishment
     Private PropBGCNneedAnnNum(5) As Short      ' Annual count of the proportion of BG C needed calcs
     Private RGRLgtModSum(5) As Single           ' Annual sum of the light modifier of the relative growth rate
-    Private RGRLgtModNum(5) As Short            ' Annual count of the light modifier of the relative growth rate
+    Private RGRLgtModNum(5) As Integer          ' Annual count of the light modifier of the relative growth rate
     Private CNPPDaySpp(5) As Single             ' Daily net primary productivity by plant species
     Private CNPPYrSpp(5) As Single              ' Annual net primary productivity by plant species
     Private CANPPYrSpp(5) As Single             ' Annual aboveground net primary productivity by plant species
@@ -955,6 +955,8 @@ Partial Module MondrianMod1
         ' Elevations are in metres, with 0 at the top of the MSOM layer. MSOM reaches down to
         ' MSOMdepth (see VertDimCalcs).
         MSOMdepth = -0.3        ' Initial MSOM depth start
+        ' Parameter 331 is per m2; RNP(1) holds the whole-grid total.
+        RNP(1) = ParaValue(331) * GridArea      ' Initial DIN in area of grid cells [gN]
 
         'INITIALIZE ALL GCP POOLS AND STORAGE STRUCTURES
         Dim ix As Short      'x-coordinate index of the GCP grid
@@ -1335,8 +1337,6 @@ Partial Module MondrianMod1
         GCPinit(8) = ParaValue(328)
         GCPinit(9) = ParaValue(329)
         GCPinit(10) = ParaValue(330)
-        ' Parameter 331 is per m2; RNP(1) holds the whole-grid total.
-        RNP(1) = ParaValue(331) * GridArea      ' Initial DIN in area of grid cells [gN]
         RNPINexprop = ParaValue(351)            ' Proportion of RNP mineral N that flows out from the system
         DetExpProp = ParaValue(352)             ' Proportion of GCP litter detritus that flows out from the system [/yr]
         kMSOM = ParaValue(353)                  ' MSOM decomp rate constant
@@ -1472,6 +1472,8 @@ Partial Module MondrianMod1
         For isp = 1 To 5
             PropBGCNneedAnnTot(isp) = 0.0
             PropBGCNneedAnnNum(isp) = 0
+            RGRLgtModSum(isp) = 0.0
+            RGRLgtModNum(isp) = 0
         Next isp
 
         ' Zero out values for the litter decay constant calcs:
@@ -1968,6 +1970,111 @@ Partial Module MondrianMod1
             PIP(ispp, iindp, 4) -= PBNsafe
             PIP(ispp, iind, 4) += PBNsafe
         End If
+    End Sub
+
+    ' ==== AGPlantGrowth - Grows the live AG stems each growing-season day and allocates C to the BG part ====
+    Private Sub AGPlantGrowth(iday As Short)
+        ' Functions:        Grow each live AG stem at relGrate, reduced by light competition (LgtComp) and
+        '                   limited by the N its BG part can send up; CallocBGprop of the new C goes to the
+        '                   BG part. The new C is fixed from the air, so it enters the C mass balance here.
+        ' Called by:        MondrianMain
+        ' Calls:            AGHeightCalc
+        Dim isp As Short            ' Species index
+        Dim iind As Short           ' Individual index
+        Dim jsp As Short            ' Species index of a neighbouring individual
+        Dim jind As Short           ' Index of a neighbouring individual
+        Dim ix As Short             ' x-coordinate index of the GCP grid
+        Dim iy As Short             ' y-coordinate index of the GCP grid
+        Dim LgtMod As Single        ' Light modifier of the relative growth rate [0 to 1]
+        Dim BioAbove As Single      ' AG biomass of taller stems layered above this one [g/m2]
+        Dim GrowC As Single         ' Potential new C of the individual for the day [gC]
+        Dim AGgrowC As Single       ' New AG green C [gC]
+        Dim BGallocC As Single      ' New C allocated to the BG part [gC]
+        Dim AGgrowN As Single       ' N sent up from the BG part for the new AG C [gN]
+        Dim BGNavail As Single      ' BG N above what the BG C holds at its initial C:N ratio [gN]
+        Dim CfixedDay As Single     ' C fixed by all individuals today [gC]
+
+        ' Heights first, so stems established today are seen at their height.
+        For isp = 1 To 5
+            For iind = 1 To iindmax(isp)
+                If PIP(isp, iind, 1) > 0.0 Then AGHeightCalc(isp, iind)
+            Next iind
+        Next isp
+
+        CfixedDay = 0.0
+        For isp = 1 To 5
+            For iind = 1 To iindmax(isp)
+                If PIP(isp, iind, 1) > 0.0 And PIP(isp, iind, 3) > 0.0 Then
+                    ' Light modifier from the biomass of taller stems in the same grid cell;
+                    ' LgtEHeight is the share of their biomass layered above this stem.
+                    LgtMod = 1.0
+                    If LgtComp Then
+                        ix = Int(pil(isp, iind, 1) / s) + 1
+                        iy = Int(pil(isp, iind, 2) / s) + 1
+                        BioAbove = 0.0
+                        For jsp = 1 To 5
+                            For jind = 1 To iindmax(jsp)
+                                If PIP(jsp, jind, 1) > 0.0 And Phgt(jsp, jind) > Phgt(isp, iind) Then
+                                    If (Int(pil(jsp, jind, 1) / s) + 1) = ix And (Int(pil(jsp, jind, 2) / s) + 1) = iy Then
+                                        BioAbove += (PIP(jsp, jind, 1) + PIP(jsp, jind, 6)) / cconcTissue
+                                    End If
+                                End If
+                            Next jind
+                        Next jsp
+                        BioAbove = LgtEHeight(isp) * BioAbove / (s ^ 2)
+                        If BioAbove >= BioFullShade(isp) Then
+                            LgtMod = 0.0
+                        Else
+                            LgtMod = LgtExtCurveA(isp) + LgtExtCurveB(isp) * Math.Exp(-LgtExtCurveC(isp) * BioAbove)
+                            If LgtMod > 1.0 Then LgtMod = 1.0
+                            If LgtMod < 0.0 Then LgtMod = 0.0
+                        End If
+                    End If
+                    RGRLgtModSum(isp) += LgtMod
+                    RGRLgtModNum(isp) += 1
+
+                    ' Potential growth, split between AG and BG tissue, each up to its maximum.
+                    GrowC = PIP(isp, iind, 1) * relGrate(isp) * LgtMod
+                    AGgrowC = GrowC * (1 - CallocBGprop(isp))
+                    BGallocC = GrowC * CallocBGprop(isp)
+                    If AGgrowC > maxPlantAGC(isp) - PIP(isp, iind, 1) Then AGgrowC = maxPlantAGC(isp) - PIP(isp, iind, 1)
+                    If AGgrowC < 0.0 Then AGgrowC = 0.0
+                    If BGallocC > maxPlantBGC(isp) - PIP(isp, iind, 3) Then BGallocC = maxPlantBGC(isp) - PIP(isp, iind, 3)
+                    If BGallocC < 0.0 Then BGallocC = 0.0
+
+                    ' N for the new AG tissue comes from the BG N above what the BG C holds.
+                    AGgrowN = AGgrowC / initAGCNrat(isp)
+                    BGNavail = PIP(isp, iind, 4) - PIP(isp, iind, 3) / initBGCNrat(isp)
+                    If BGNavail < 0.0 Then BGNavail = 0.0
+                    If AGgrowN > BGNavail Then
+                        LFASpp(isp, 5) += 1     ' AG growth limited because not enough N is in the BG part
+                        If AGgrowN > 0.0 Then
+                            BGallocC = BGallocC * BGNavail / AGgrowN
+                            AGgrowC = AGgrowC * BGNavail / AGgrowN
+                        End If
+                        AGgrowN = BGNavail
+                    End If
+
+                    PIP(isp, iind, 1) += AGgrowC
+                    PIP(isp, iind, 2) += AGgrowN
+                    PIP(isp, iind, 4) -= AGgrowN
+                    PIP(isp, iind, 3) += BGallocC
+                    AGHeightCalc(isp, iind)
+
+                    ' NPP tallies are per m2 of grid.
+                    CNPPDaySpp(isp) += (AGgrowC + BGallocC) / GridArea
+                    CNPPYrSpp(isp) += (AGgrowC + BGallocC) / GridArea
+                    CANPPYrSpp(isp) += AGgrowC / GridArea
+                    CNPPYr += (AGgrowC + BGallocC) / GridArea
+                    CAGgrowthYr += AGgrowC / GridArea
+                    CBGallocYr += BGallocC / GridArea
+                    CfixedDay += AGgrowC + BGallocC
+                End If
+            Next iind
+        Next isp
+
+        ' Photosynthetic C enters the ecosystem.
+        EcosCinout += CfixedDay
     End Sub
 
     ' ==== AGHeightCalc - The sub to calculate the height of each individual's AG biomass ====
@@ -2696,7 +2803,7 @@ Partial Module MondrianMod1
 
         ' Calculate the effect of temperature on MUCK and MSOM decomposition rates.
         If TeffOM = True Then
-            Sig1 = Math.Exp(0.06931 * (TdayOM - 20))
+            Sig1 = Math.Exp(0.06931 * (If(TeffLitOM, TlitOM, TdayOM) - 20))
         Else
             Sig1 = 1.0
         End If
@@ -3142,15 +3249,15 @@ Partial Module MondrianMod1
 
             If PrintSuppress = False Then
                 OutputComments(15) = "This output file emphasizes detailed results for species 1, primarily for model testing."
-                For i = 1 To 13
+                For i = 1 To 16
                     PrintLine(13, OutputComments(i))
                 Next
                 OutputComments(15) = "Genet and ramet info for all individuals with belowground tissue, at end of model run. "
-                For i = 1 To 13
+                For i = 1 To 16
                     PrintLine(15, OutputComments(i))
                 Next
                 OutputComments(15) = "Results of Logical Flow Analysis by Species, each year. "
-                For i = 1 To 13
+                For i = 1 To 16
                     PrintLine(16, OutputComments(i))
                 Next
             End If

@@ -2077,9 +2077,10 @@ FinishSub:
             For iind = 1 To iindmax(ispp)
                 If PIP(ispp, iind, 1) > 0 And PIP(ispp, iind, 3) > 0 Then
 
-                    '*** Light modifier from the biomass of taller stems in the same grid cell.
+                    '*** Light modifier from the biomass of taller stems in the same grid cell;
+                    'LgtEHeight is the share of their biomass layered above this stem.
                     LgtMod = 1
-                    If LgtComp = True And Phgt(ispp, iind) < LgtEHeight(ispp) Then
+                    If LgtComp = True Then
                         iloc = Int(pil(ispp, iind, 1) / s) + 1
                         jloc = Int(pil(ispp, iind, 2) / s) + 1
                         BioAbove = 0
@@ -2092,7 +2093,7 @@ FinishSub:
                                 End If
                             Next jind
                         Next jspp
-                        BioAbove = BioAbove / (s ^ 2)  'g biomass/m2 above this stem
+                        BioAbove = LgtEHeight(ispp) * BioAbove / (s ^ 2)  'g biomass/m2 above this stem
                         If BioAbove >= BioFullShade(ispp) Then
                             LgtMod = 0
                         Else
