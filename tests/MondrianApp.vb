@@ -40,6 +40,24 @@ Public Class MondrianApp
         Modl.GetField(field, Flags).SetValue(Nothing, v)
     End Sub
 
+    ''' <summary>One element of a module array, as Double.</summary>
+    Public Function At(ByVal field As String, ParamArray idx() As Integer) As Double
+        Return Convert.ToDouble(CType(Value(field), Array).GetValue(idx))
+    End Function
+
+    Public Sub SetAt(ByVal field As String, ByVal v As Double, ParamArray idx() As Integer)
+        Dim a = CType(Value(field), Array)
+        a.SetValue(Convert.ChangeType(v, a.GetType().GetElementType()), idx)
+    End Sub
+
+    ''' <summary>Reads the inputs and sets up the first run, as Finalize and Run do.</summary>
+    Public Sub StartRun()
+        Begin(batch:=False)
+        Click("IntfcMain", "CmdFinalize")
+        CallSub("ParaAssign")
+        CallSub("RunInit", 1, 1)
+    End Sub
+
     Public Function CallSub(ByVal name As String, ParamArray args() As Object) As Object
         Return Modl.GetMethod(name, Flags).Invoke(Nothing, args)
     End Function
@@ -55,6 +73,25 @@ Public Class MondrianApp
     Public Sub Click(ByVal formName As String, ByVal name As String)
         CType(Ctl(formName, name), Button).PerformClick()
         Application.DoEvents()
+    End Sub
+
+    ''' <summary>
+    ''' Clicks a Browse button with the chosen path already on its dialog, and closes the dialog
+    ''' as soon as it shows, as a user who confirms the path does.
+    ''' </summary>
+    Public Sub Browse(ByVal button As String, ByVal dialog As String, ByVal chosen As String)
+        Dim main = Form("IntfcMain")
+        Dim dlg As Object = main.GetType().GetProperty(dialog, Flags).GetValue(main)
+        If TypeOf dlg Is FolderBrowserDialog Then dlg.SelectedPath = chosen Else dlg.FileName = chosen
+        Dim closer As New Timer With {.Interval = 300}
+        AddHandler closer.Tick, Sub()
+                                    For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
+                                        If f.Modal Then f.Close()
+                                    Next
+                                End Sub
+        closer.Start()
+        Click("IntfcMain", button)
+        closer.Stop()
     End Sub
 
     Public Function InputFile(ByVal kind As String) As String
@@ -91,7 +128,7 @@ Public Class MondrianApp
         For Each line In Result("ResultsBGC")
             Dim cols = line.Split(New Char() {" "c, ","c}, StringSplitOptions.RemoveEmptyEntries)
             Dim n As Integer
-            If cols.Length > 20 AndAlso Integer.TryParse(cols(0), n) AndAlso Integer.TryParse(cols(1), n) Then rows.Add(cols)
+            If cols.Length > 20 AndAlso Integer.TryParse(cols(0), n) Then rows.Add(cols)
         Next
         Return rows
     End Function

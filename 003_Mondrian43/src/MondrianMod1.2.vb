@@ -81,6 +81,7 @@ Partial Module MondrianMod1
                 Input(25, FlushProp(PlantYear, PlantDay))
             Next
         Next
+        FileClose(25)
 
         'read batch parameter change section from the batch file -- if applicable
         If LargeRunSet = True Then
@@ -386,11 +387,6 @@ Partial Module MondrianMod1
         GCPinit(9) = ParaValue(429)
         GCPinit(10) = ParaValue(430)
 
-        ' The input value is per unit area. RNP holds the total over the whole grid, and
-        ' NutrientInputs adds grid totals to it.
-        RNP(1) = ParaValue(431) * GridArea
-        RNP(2) = ParaValue(432) * GridArea
-
         FlushPropMult = ParaValue(451)
         DetExpProp = ParaValue(452)
         kMSOM = ParaValue(453)
@@ -581,6 +577,8 @@ Partial Module MondrianMod1
         For iSpp = 1 To 5
             PropBGCNneedAnnTot(iSpp) = 0.0#
             PropBGCNneedAnnNum(iSpp) = 0
+            RGRLgtModSum(iSpp) = 0.0#
+            RGRLgtModNum(iSpp) = 0
         Next
 
         'Initialize growing season calculations on each grid-cell

@@ -532,6 +532,109 @@ Partial Module MondrianMod1
 
 #End Region
 
+#Region "AGPlantGrowth: Grow live aboveground stems and allocate part of the new carbon belowground."
+    Private Sub AGPlantGrowth(ByVal iday As Short)
+        'This subroutine grows each live stem at relGrate, reduced by light competition (LgtComp) and limited by the nitrogen its rhizome internode can send up.
+        'CallocBGprop of the new carbon goes to the rhizome internode. The new carbon is fixed from the air, so it enters the carbon mass balance here.
+
+        'Local Variables
+        Dim ispp, jspp As Short 'species of the growing stem and of a neighbouring stem
+        Dim iind, jind As Integer 'individual number of the growing stem and of a neighbouring stem
+        Dim ix, iy As Short 'x grid coordinate and y grid coordinate
+        Dim LgtMod As Single 'Light modifier of the relative growth rate, 0 to 1
+        Dim BioAbove As Single 'Biomass of taller stems layered above this stem (g m^-2)
+        Dim GrowC As Single 'Potential new carbon of the stem for the day (g)
+        Dim AGgrowC As Single 'New aboveground carbon (g)
+        Dim BGallocC As Single 'New carbon allocated to the rhizome internode (g)
+        Dim AGgrowN As Single 'Nitrogen sent up from the rhizome internode for the new aboveground carbon (g)
+        Dim BGNavail As Single 'Rhizome nitrogen above what its carbon holds at the initial belowground C:N ratio (g)
+        Dim CfixedDay As Single 'Carbon fixed by all stems today (g)
+
+        'Heights first, so stems established today are seen at their height.
+        For ispp = 1 To 5
+            For iind = 1 To iindmax(ispp)
+                If PIP(ispp, iind, 1) > 0 Then AGHeightCalc(ispp, iind)
+            Next
+        Next
+
+        CfixedDay = 0
+        For ispp = 1 To 5
+            For iind = 1 To iindmax(ispp)
+                If PIP(ispp, iind, 1) > 0 And PIP(ispp, iind, 3) > 0 Then
+                    'Light modifier from the biomass of taller stems in the same grid cell; LgtEHeight is the share of their biomass layered above this stem.
+                    LgtMod = 1
+                    If LgtComp Then
+                        ix = Int(pil(ispp, iind, 1) / s) + 1
+                        iy = Int(pil(ispp, iind, 2) / s) + 1
+                        BioAbove = 0
+                        For jspp = 1 To 5
+                            For jind = 1 To iindmax(jspp)
+                                If PIP(jspp, jind, 1) > 0 And Phgt(jspp, jind) > Phgt(ispp, iind) Then
+                                    If Int(pil(jspp, jind, 1) / s) + 1 = ix And Int(pil(jspp, jind, 2) / s) + 1 = iy Then
+                                        BioAbove = BioAbove + (PIP(jspp, jind, 1) + PIP(jspp, jind, 6)) / cconcTissue
+                                    End If
+                                End If
+                            Next
+                        Next
+                        BioAbove = LgtEHeight(ispp) * BioAbove / (s ^ 2)
+                        If BioAbove >= BioFullShade(ispp) Then
+                            LgtMod = 0
+                        Else
+                            LgtMod = LgtExtCurveA(ispp) + LgtExtCurveB(ispp) * Math.Exp(-LgtExtCurveC(ispp) * BioAbove)
+                            If LgtMod > 1 Then LgtMod = 1
+                            If LgtMod < 0 Then LgtMod = 0
+                        End If
+                    End If
+                    RGRLgtModSum(ispp) = RGRLgtModSum(ispp) + LgtMod
+                    RGRLgtModNum(ispp) = RGRLgtModNum(ispp) + 1
+
+                    'Potential growth, split between aboveground tissue and rhizome internode, each up to its maximum.
+                    GrowC = PIP(ispp, iind, 1) * relGrate(ispp) * LgtMod
+                    AGgrowC = GrowC * (1 - CallocBGprop(ispp))
+                    BGallocC = GrowC * CallocBGprop(ispp)
+                    If AGgrowC > maxPlantAGC(ispp) - PIP(ispp, iind, 1) Then AGgrowC = maxPlantAGC(ispp) - PIP(ispp, iind, 1)
+                    If AGgrowC < 0 Then AGgrowC = 0
+                    If BGallocC > maxPlantBGC(ispp) - PIP(ispp, iind, 3) Then BGallocC = maxPlantBGC(ispp) - PIP(ispp, iind, 3)
+                    If BGallocC < 0 Then BGallocC = 0
+
+                    'Nitrogen for the new aboveground tissue comes from the rhizome nitrogen above what its carbon holds.
+                    AGgrowN = AGgrowC / initAGCNrat(ispp)
+                    BGNavail = PIP(ispp, iind, 4) - PIP(ispp, iind, 3) / initBGCNrat(ispp)
+                    If BGNavail < 0 Then BGNavail = 0
+                    If AGgrowN > BGNavail Then
+                        'Aboveground growth limited because not enough nitrogen is in the belowground part to send up.
+                        LFASpp(ispp, 5) = LFASpp(ispp, 5) + 1
+                        If AGgrowN > 0 Then
+                            BGallocC = BGallocC * BGNavail / AGgrowN
+                            AGgrowC = AGgrowC * BGNavail / AGgrowN
+                        End If
+                        AGgrowN = BGNavail
+                    End If
+
+                    PIP(ispp, iind, 1) = PIP(ispp, iind, 1) + AGgrowC
+                    PIP(ispp, iind, 2) = PIP(ispp, iind, 2) + AGgrowN
+                    PIP(ispp, iind, 4) = PIP(ispp, iind, 4) - AGgrowN
+                    PIP(ispp, iind, 3) = PIP(ispp, iind, 3) + BGallocC
+                    AGHeightCalc(ispp, iind)
+
+                    'Productivity sums are per m^2 of grid.
+                    CNPPDaySpp(ispp) = CNPPDaySpp(ispp) + (AGgrowC + BGallocC) / GridArea
+                    CNPPYrSpp(ispp) = CNPPYrSpp(ispp) + (AGgrowC + BGallocC) / GridArea
+                    CANPPYrSpp(ispp) = CANPPYrSpp(ispp) + AGgrowC / GridArea
+                    CNPPYr = CNPPYr + (AGgrowC + BGallocC) / GridArea
+                    CAGgrowthYr = CAGgrowthYr + AGgrowC / GridArea
+                    CBGallocYr = CBGallocYr + BGallocC / GridArea
+                    CfixedDay = CfixedDay + AGgrowC + BGallocC
+                End If
+            Next
+        Next
+
+        'Photosynthetic carbon enters the ecosystem.
+        EcosCinout = EcosCinout + CfixedDay
+    End Sub
+
+#End Region
+
 #Region "AGHeightCalc: Calculate the height of an aboveground tissue provided its identpip properties (ispp and iind numbers) and its live and dead aboveground biomass."
     Private Sub AGHeightCalc(ByVal ispp As Integer, ByVal iind As Integer)
         'This subroutine calculates the height of an individual stem, based on its aboveground biomass.

@@ -715,6 +715,10 @@ Partial Module MondrianMod1
         ' Example: an AZdepth of -0.5 becomes -0.3.
         MSOMdepth = -0.3
         If AZdepth < MSOMdepth Then AZdepth = MSOMdepth
+        ' The input value is per unit area. RNP holds the total over the whole grid, and
+        ' NutrientInputs adds grid totals to it.
+        RNP(1) = ParaValue(431) * GridArea
+        RNP(2) = ParaValue(432) * GridArea
         Dim ix, iy As Int16
         For ix = 1 To GridixMax
             For iy = 1 To GridiyMax
