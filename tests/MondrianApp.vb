@@ -50,12 +50,13 @@ Public Class MondrianApp
         a.SetValue(Convert.ChangeType(v, a.GetType().GetElementType()), idx)
     End Sub
 
-    ''' <summary>Reads the inputs and sets up the first run, as Finalize and Run do.</summary>
+    ''' <summary>Reads the inputs and sets up the first year of the first run, as Finalize and Run do.</summary>
     Public Sub StartRun()
         Begin(batch:=False)
         Click("IntfcMain", "CmdFinalize")
         CallSub("ParaAssign")
         CallSub("RunInit", 1, 1)
+        CallSub("YearInit", CShort(1))
     End Sub
 
     Public Function CallSub(ByVal name As String, ParamArray args() As Object) As Object
