@@ -1,6 +1,3 @@
-Imports System.Diagnostics
-Imports System.IO
-
 ''' <summary>
 ''' The jobs each program offers, run through its forms as a user runs them. The three programs
 ''' share the forms, so each job is one test over all three.

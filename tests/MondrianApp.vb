@@ -1,6 +1,3 @@
-Imports System.IO
-Imports System.Reflection
-
 ''' <summary>
 ''' Drives one of the three programs as a user does: through its own forms, which the module
 ''' holds in its fields, and the result files it writes.

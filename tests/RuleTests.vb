@@ -1,5 +1,3 @@
-Imports System.IO
-
 ''' <summary>
 ''' The rules the runs rest on: plant growth against its N and light, and what each run starts
 ''' from. Shared rules are one test over the programs that hold them.
