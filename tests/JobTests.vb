@@ -54,6 +54,18 @@ Public Class JobTests
         Assert.False(app.Ctl("IntfcMain", "CmdBrowseOfolder").Enabled)
         Assert.False(app.Ctl("IntfcMain", "CmdFinalize").Enabled)
         Assert.True(app.Ctl("IntfcMain", "CmdRunBegin").Enabled)
+
+        'A batch file that changes all 15 parameters, with no 0 to end the list.
+        Dim idx = {11, 12, 13, 14, 15, 21, 22, 23, 24, 25, 31, 32, 33, 34, 35}
+        Dim full As New MondrianApp(program)
+        Dim b As String = Path.Combine(full.Output, "batch15.txt")
+        File.WriteAllText(b, String.Join(vbLf, {"""all 15""", """c""", "1, " & String.Join(", ", idx),
+            "0" & String.Concat(idx.Select(Function(i) ", ""p" & i & """")), "1" & String.Concat(idx.Select(Function(i) ", " & (1000 + i)))}))
+        full.Begin(batch:=True)
+        full.Browse("CmdBrowseBfile", "OpenFileDialog3", b)
+        full.Click("IntfcMain", "CmdFinalize")
+        full.CallSub("ParaRevise", CShort(1))
+        Assert.All(idx, Sub(i) Assert.Equal(1000 + i, full.At("ParaValue", i)))
     End Sub
 
     <Theory, InlineData("Mondrian40", "Sp1"), InlineData("Mondrian42", "Sp1"), InlineData("Mondrian43", "BrVis")>
@@ -71,6 +83,7 @@ Public Class JobTests
         Assert.True(app.Form("EndMsg").Visible)
         Dim rows = app.BGCRows()
         Assert.Equal(6, rows.Count)   '2 stochastic runs of 3 years
+        Assert.DoesNotContain(app.Result("ResultsBGC"), Function(l) l.Contains("NaN"))
         For Each f In {"PGR", "LFASpp", extra}
             Assert.True(File.Exists(Path.Combine(app.Output, "MondrianResults" & f & ".txt")), f)
         Next

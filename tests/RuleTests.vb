@@ -81,6 +81,60 @@ Public Class RuleTests
         Assert.Equal(1, app.Value("ninsubset"))
     End Sub
 
+    <Theory, InlineData("Mondrian40"), InlineData("Mondrian42"), InlineData("Mondrian43")>
+    Public Sub PoolsWithoutNOrCPassOnNoN(ByVal program As String)
+        Dim app As New MondrianApp(program)
+        app.StartRun()
+        'Standing dead with C but no N falls in late winter without N.
+        Plant(app, 1, 0.1, 0, 0.5 * app.At("maxPlantBGC", 1), 0)
+        app.SetAt("PIP", 5, 1, 1, 6)
+        app.SetAt("PIP", 0, 1, 1, 7)
+        app.CallSub("Litterfall", CShort(1), CShort(70))
+        Assert.True(app.At("PIP", 1, 1, 6) < 5)
+        Assert.Equal(0, app.At("PIP", 1, 1, 7))
+        'An empty MUCK pool mineralises nothing.
+        app.SetAt("GCP", 0, 1, 1, 9)
+        app.SetAt("GCP", 0, 1, 1, 10)
+        app.CallSub("DetritalDyn", CShort(1), CShort(150))
+        Assert.All(Enumerable.Range(1, 10), Sub(k) Assert.False(Double.IsNaN(app.At("GCP", 1, 1, k)) Or Double.IsInfinity(app.At("GCP", 1, 1, k)), "pool " & k))
+        Assert.False(Double.IsNaN(app.At("RNP", 1)))
+    End Sub
+
+    <Theory, InlineData("Mondrian40"), InlineData("Mondrian42"), InlineData("Mondrian43")>
+    Public Sub NeighbourhoodLitterWeighsTheDecayRateOfEachCellItFallsIn(ByVal program As String)
+        Dim app As New MondrianApp(program)
+        app.StartRun()
+        app.SetValue("LitSpatDistr", Convert.ChangeType(2, app.Value("LitSpatDistr").GetType()))
+        app.SetAt("pil", 0.1, 1, 1, 1)
+        app.SetAt("pil", 0.1, 1, 1, 2)
+        Dim own As Double = app.At("gckcalcs", 1, 1, 1)
+        Dim neighbour As Double = app.At("gckcalcs", 2, 2, 1)
+        app.CallSub("LitterfallSpat", 16.0F, 1.0F, 1, 1)
+        Assert.Equal(8, app.At("gckcalcs", 1, 1, 1) - own, 4)
+        Assert.Equal(1, app.At("gckcalcs", 2, 2, 1) - neighbour, 4)
+    End Sub
+
+    <Theory, InlineData("Mondrian40"), InlineData("Mondrian42"), InlineData("Mondrian43")>
+    Public Sub RhizomesWithoutStemsCountAYearWhateverDayTheSeasonEnds(ByVal program As String)
+        Dim app As New MondrianApp(program)
+        app.StartRun()
+        app.SetValue("GSend", Convert.ChangeType(277, app.Value("GSend").GetType()))
+        Plant(app, 1, 0.1, 0, 0.000001, 0)
+        app.CallSub("AGStemEstablish", CShort(275))
+        Assert.Equal(0, app.At("PIP", 1, 1, 1))
+        Assert.Equal(1, app.At("pgr", 1, 1, 5))
+    End Sub
+
+    <Theory, InlineData("Mondrian40"), InlineData("Mondrian42"), InlineData("Mondrian43")>
+    Public Sub GenetsOfOneBatchAreScatteredIndependently(ByVal program As String)
+        Dim app As New MondrianApp(program)
+        app.StartRun()
+        app.CallSub("DistrRandom", CShort(1), CShort(50), CShort(app.At("igenmax", 1) + 1))
+        Dim n As Integer = CInt(app.At("iindmax", 1))
+        Dim xs = Enumerable.Range(1, n).Select(Function(i) app.At("pil", 1, i, 1)).ToList()
+        Assert.True(n >= 50 And xs.Distinct().Count() > 0.9 * n, xs.Distinct().Count() & " of " & n)
+    End Sub
+
     <Fact>
     Public Sub Mondrian40LitterCoolsOrganicMatterDecompositionWithTeffLitOM()
         Dim app As New MondrianApp("Mondrian40")

@@ -528,9 +528,10 @@ Partial Module MondrianMod1
         ' Each species reseeds the generator with its own fixed value before placing plants.
         Randomize(seedval)
 
-        ' The whole request is refused if igen + inumb > maxgenets. With igen = 99 and maxgenets =
-        ' 100, one ramet is placed, as genet 99, but a request for two is refused.
-        If (igen + inumb) > maxgenets Then
+        ' The whole request is refused if its last genet, igen + inumb - 1, passes maxgenets. With
+        ' igen = 99 and maxgenets = 100, two ramets are placed, as genets 99 and 100, but a
+        ' request for three is refused.
+        If (igen + inumb - 1) > maxgenets Then
             MsgBox("Mondrian tried to create more than " & CStr(maxgenets) & " genets in species " & CStr(isp) & ". The genets were not created and an error was logged.")
             ErrCount = ErrCount + 1
             ErrLast = 18
@@ -639,7 +640,7 @@ Partial Module MondrianMod1
 
         Randomize()
 
-        If (igen + inumb) > maxgenets Then
+        If (igen + inumb - 1) > maxgenets Then
             MsgBox("Mondrian tried to create more than " & CStr(maxgenets) & " genets in species " & CStr(isp) & ". The genets were not created and an error was logged.")
             ErrCount = ErrCount + 1
             ErrLast = 18
@@ -713,7 +714,6 @@ Partial Module MondrianMod1
         Dim Y As Single    ' Another random number, drawn from ( -1 < Y < 1 ) [-]
         Dim Z As Single    ' x2 + y2; must be < 1  [-]
 
-        Randomize()
         ' Polar method. A point is drawn in the square -1 to 1 until it lies inside the unit
         ' circle, then X is scaled to a standard normal value with mean 0 and standard deviation
         ' 1. About 21% of draws are rejected (1 - pi/4). The second normal value that Y could give
@@ -1866,7 +1866,7 @@ Partial Module MondrianMod1
                         End If
                     End If
                     ' === Increment the BG die-off counter if AG live mass is 0 at the end of the growing season ===
-                    If PIP(isp, iind, 1) = 0.0 And iday >= (GSend - 1) Then
+                    If PIP(isp, iind, 1) = 0.0 And iday > (GSend - 5) Then
                         pgr(isp, iind, 5) += 1
                         If pgr(isp, iind, 5) = BGpersist Then         ' BG part dies after BGpersist years without a live AG stem
                             BGMortality(isp, iind)
@@ -2344,7 +2344,7 @@ Partial Module MondrianMod1
                                 End If
                             End If
                             dCAG = ((PIP(isp, iind, 6) * PlantLitProp(isp)) / 45)    ' Assumed to work day by day to get the year loss, not yearly loss.
-                            dNAG = dCAG / Nccrat
+                            If Nccrat > 0.0 Then dNAG = dCAG / Nccrat Else dNAG = 0.0
                             If PIP(isp, iind, 6) - dCAG < 0.1 Or iday = GSstart - 1 Then
                                 dCAG = PIP(isp, iind, 6)
                                 dNAG = PIP(isp, iind, 7)
@@ -2563,8 +2563,8 @@ Partial Module MondrianMod1
                         If tempy2 > GridiyMax Then tempy2 = 1
                         GCP(tempx2, tempy2, 1) += ((CShootLit) / 16)
                         GCP(tempx2, tempy2, 2) += ((NShootLit) / 16)
-                        gckcalcs(tempx1, tempy1, 1) += ((CShootLit) / 16)
-                        gckcalcs(tempx1, tempy1, 2) += (((CShootLit / 16) * kLit(ispp)))
+                        gckcalcs(tempx2, tempy2, 1) += ((CShootLit) / 16)
+                        gckcalcs(tempx2, tempy2, 2) += (((CShootLit / 16) * kLit(ispp)))
                     Next j
                 Next i
         End Select
@@ -2834,8 +2834,8 @@ Partial Module MondrianMod1
         msombloss *= (msomwlvlratio * MSOMAnmod) + (1 - msomwlvlratio)
 
         ' Mineral N is released at each pool's own C:N ratio.
-        muckbN = muckbloss * GCP(ix, iy, 10) / GCP(ix, iy, 9)
-        msombN = msombloss * GCP(ix, iy, 6) / GCP(ix, iy, 5)
+        If GCP(ix, iy, 9) > 0.0 Then muckbN = muckbloss * GCP(ix, iy, 10) / GCP(ix, iy, 9) Else muckbN = 0.0
+        If GCP(ix, iy, 5) > 0.0 Then msombN = msombloss * GCP(ix, iy, 6) / GCP(ix, iy, 5) Else msombN = 0.0
         ' On the day before the growing season, kL becomes the mass-weighted mean kLit of the
         ' litter that fell this year, or species 1's rate if none fell. It then holds for a year.
         If iday = (GSstart - 1) Then

@@ -542,9 +542,9 @@ Module MondrianMod1
         End Select
         Randomize(initsd)
 
-        ' The whole batch is skipped if it could pass maxgenets; none are created. Example: start
-        ' 96 with 5 ramets gives 101 > 100.
-        If igen + inumb > maxgenets Then
+        ' The whole batch is skipped if its last genet would pass maxgenets; none are created.
+        ' Example: start 96 with 6 ramets ends at 101 > 100.
+        If igen + inumb - 1 > maxgenets Then
             MsgBox("Mondrian tried to create more than " & maxgenets & " genets in species " & isp & ". The genets were not created and an error was logged.")
             ErrCount = ErrCount + 1
             ErrLast = 18
@@ -611,7 +611,6 @@ Module MondrianMod1
                 pgr(isp, ixy, 9) = 0
                 pgr(isp, ixy, 10) = 0
                 '*** Assign ramet orientation angle to each ramet. mfmod10p3.
-                Randomize()
                 ' The heading is in radians in 0 to 6.28; rhizome steps turn from this angle.
                 pga(isp, ixy) = 6.28 * Rnd()
             End If
@@ -624,7 +623,6 @@ FinishSub:
     '*** Standard normal random deviate (polar method).
     Private Function NormDist() As Single
 
-        Randomize()
         Dim rsq As Single = 1
         Dim v1 As Single
         Dim v2 As Single
@@ -978,14 +976,15 @@ FinishSub:
             ' Batch layout: 2 comments, ninsubset (at most 250), 15 parameter indices, a number
             ' plus 15 names, then per subset a number plus 15 values.
             Input(23, ninsubset)
+            nLRParaChangVars = 15
             For i = 1 To 15
                 Input(23, LRParaChangeIndex(i))
-                ' A zero index ends the list. Zero slots never match a parameter in ParaRevise.
-                If LRParaChangeIndex(i) = 0 Then nLRParaChangVars = i - 1
+                ' The first zero index ends the list; with no zero, all 15 are used.
+                If LRParaChangeIndex(i) = 0 And nLRParaChangVars = 15 Then nLRParaChangVars = i - 1
             Next i
             'Print out LRS Parameters Change Index numbers
             If parainputdesired = True Then
-                Print(24, lototaln)
+                Print(24, ninsubset)
                 Print(24, " ")
                 For i = 1 To 15
                     Print(24, LRParaChangeIndex(i))
@@ -1946,10 +1945,10 @@ FinishSub:
                     End If 'end parent test
 
                     'Count days without AG stem at the end of the growing season:
-                    If PIP(ispp, iind, 1) = 0 And iday >= GSend - 1 Then
-                        ' Only days GSend - 1 and GSend qualify, and this sub only runs on
-                        ' multiples of 5. So the counter gains at most 1 per year, on whichever of
-                        ' those two days is a multiple of 5.
+                    If PIP(ispp, iind, 1) = 0 And iday > GSend - 5 Then
+                        ' Only the last five days of the season qualify, and this sub only runs on
+                        ' multiples of 5. So the counter gains 1 per year, on whichever of those
+                        ' days is a multiple of 5.
                         pgr(ispp, iind, 5) = pgr(ispp, iind, 5) + 1
                         ' BG death happens when the counter equals BGpersist exactly. pgr slot 5
                         ' is reset only in BGRhizEstab, when this ramet makes a daughter.
@@ -2483,8 +2482,9 @@ FinishSub:
                             'Bug fix mfmod10p4.
                             Clitterfall = PIP(ispp, iind, 6) * PlantLitProp(ispp) / 45
                             ' Each day PlantLitProp / 45 of what remains falls, e.g. 0.5 / 45 is
-                            ' about 1.1% per day. N falls at the stem's current C:N.
-                            Nlitterfall = Clitterfall / ratio
+                            ' about 1.1% per day. N falls at the stem's current C:N; a stem with
+                            ' no N drops none.
+                            If ratio > 0 Then Nlitterfall = Clitterfall / ratio Else Nlitterfall = 0
 
                             '*** Bug fix mfm.pvr4: extra fix 10p4.
                             If (PIP(ispp, iind, 6) - Clitterfall < 0.1) Or (iday = GSstart - 1) Then  'make sure all standing dead falls before growing season
@@ -2713,10 +2713,8 @@ FinishSub:
                         If jp > GridiyMax Then jp = 1
                         GCP(k, jp, 1) = GCP(k, jp, 1) + (CShootLit / 16)
                         GCP(k, jp, 2) = GCP(k, jp, 2) + (NShootLit / 16)
-                        ' Every share of this option is added to the ramet's own cell in the
-                        ' decay-weighting sums.
-                        gckcalcs(ifill, jfill, 1) += (CShootLit / 16)
-                        gckcalcs(ifill, jfill, 2) += (CShootLit / 16) * kLit(ispp)
+                        gckcalcs(k, jp, 1) += (CShootLit / 16)
+                        gckcalcs(k, jp, 2) += (CShootLit / 16) * kLit(ispp)
                     Next j
                 Next kloop
             Case Else
@@ -3056,8 +3054,8 @@ FinishSub:
         jCP1 *= Fwater * MSOMAnmod + (1 - Fwater)
         ' MUCK and MSOM lose N at their current pool C:N, so decay does not change either pool's
         ' ratio.
-        jN21 = jC21 * GCP(ix, iy, 10) / GCP(ix, iy, 9)
-        jNP1 = jCP1 * GCP(ix, iy, 6) / GCP(ix, iy, 5)
+        If GCP(ix, iy, 9) > 0 Then jN21 = jC21 * GCP(ix, iy, 10) / GCP(ix, iy, 9) Else jN21 = 0
+        If GCP(ix, iy, 5) > 0 Then jNP1 = jCP1 * GCP(ix, iy, 6) / GCP(ix, iy, 5) Else jNP1 = 0
 
         'Litter decay rate from the past year's litterfall, set the day before the growing season.
         If iday = GSstart - 1 Then
@@ -3273,23 +3271,23 @@ FinishSub:
         ' zeroed but the tallies still use the unclamped fluxes.
         GCPEcheck(ix, iy)
         If FracHumLit < 0 Or FracHumLit > 1 Then
-            ErrCount = 1
+            ErrCount = ErrCount + 1
             ErrLast = 19
         End If
         If FracHumBGL < 0 Or FracHumBGL > 1 Then
-            ErrCount = 1
+            ErrCount = ErrCount + 1
             ErrLast = 19
         End If
         If FracHum < 0 Or FracHum > 1 Then
-            ErrCount = 1
+            ErrCount = ErrCount + 1
             ErrLast = 19
         End If
         If Fwater < 0 Or Fwater > 1 Then
-            ErrCount = 1
+            ErrCount = ErrCount + 1
             ErrLast = 19
         End If
         If AGLqaA < 0 Or BGLqaA < 0 Or jCP1 < 0 Or jC21 < 0 Then
-            ErrCount = 1
+            ErrCount = ErrCount + 1
             ErrLast = 19
         End If
         If FracO2 < 0 Or FracO2 > 1 Or FracAnaerNDtr < 0 Or FracAnaerNDtr > 1 Then

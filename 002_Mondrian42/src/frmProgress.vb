@@ -83,7 +83,7 @@ Public Class frmProgress
         Dim gcp_area As Decimal 'Ground carbon pool per m2 in the current cell
 
         For i = 1 To GridixMax 'Read x-values of patches from created gcp array
-            For j = 1 To GridixMax 'Read y-values of patches from created GCP array 
+            For j = 1 To GridiyMax 'Read y-values of patches from created GCP array 
                 ' Cells are anchored to the right edge at x = 610, so with cell_size 15 and
                 ' GridixMax 40, i = 1 starts at 610 - 40 * 15 = 10.
                 cell_px = 610 - ((GridixMax + 1 - i) * cell_size)  'For gcp: Define point where left upper corner starts
@@ -120,16 +120,16 @@ Public Class frmProgress
 
         'Grid lines for the cells:
         g.DrawLine(penGrid, 10, 60, 10, 660) 'left verical
-        ' Grid lines start from the left edge and step by cell_size. They meet the filled cells
-        ' only when cell_size * GridixMax is exactly 600.
+        ' Grid lines are anchored to the right and bottom edges, as the filled cells are, so they
+        ' meet the cells even when cell_size * GridixMax is not exactly 600.
         For i = 1 To GridixMax Step 1
-            cell_px = 10 + (cell_size * i)
+            cell_px = 610 - ((GridixMax - i) * cell_size)
             g.DrawLine(penGrid, cell_px, 60, cell_px, 660) 'Draw verical cell lines
         Next
 
         g.DrawLine(penGrid, 10, 60, 610, 60) 'upper horizontal
-        For i = 1 To GridixMax Step 1
-            cell_py = 60 + (cell_size * i)
+        For i = 1 To GridiyMax Step 1
+            cell_py = 660 - ((GridiyMax - i) * cell_size)
             g.DrawLine(penGrid, 10, cell_py, 610, cell_py) 'Draw horizontal cell lines 
         Next
 
@@ -216,6 +216,10 @@ Public Class frmProgress
         r = New Rectangle(700, 455, 50, 15)
         'Legend: GCP successive 50 {g C} / m2 intervals:
         g.FillRectangle(SolidBrush5, r)
+
+        For Each d As IDisposable In New IDisposable() {penGrid, penBlack, myBrush, pens1, brushs1, pens2, brushs2, pens3, brushs3, pens4, brushs4, pens5, brushs5, SolidBrush0, SolidBrush1, SolidBrush2, SolidBrush3, SolidBrush4, SolidBrush5}
+            d.Dispose()
+        Next
     End Sub
 
 End Class

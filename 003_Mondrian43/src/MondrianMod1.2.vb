@@ -91,16 +91,14 @@ Partial Module MondrianMod1
             If PlusPlantFlag = True Then BatchOutFile = outputfolder & "\MondrianBatchOut.txt"
             FileOpen(24, BatchOutFile, OpenMode.Output)
             Input(23, ninsubset)
+            nLRParaChangVars = 15
             For k = 1 To 15
                 Input(23, LRParaChangeIndex(k))
-                ' Every zero index sets the count to one less than its position, so the last zero
-                ' wins. Trailing zeros after real indices do no harm because index 0 never matches
-                ' a parameter in ParaRevise. With no zero among the 15, the count keeps whatever
-                ' it held before.
-                If LRParaChangeIndex(k) = 0 Then nLRParaChangVars = k - 1
+                ' The first zero index ends the list; with no zero among the 15, all are used.
+                If LRParaChangeIndex(k) = 0 And nLRParaChangVars = 15 Then nLRParaChangVars = k - 1
             Next
             If PlusPlantFlag = True Then
-                Print(24, ParaNum)
+                Print(24, ninsubset)
                 Print(24, " ")
                 For k = 1 To 15
                     Print(24, LRParaChangeIndex(k))

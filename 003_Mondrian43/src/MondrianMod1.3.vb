@@ -394,7 +394,7 @@ Partial Module MondrianMod1
                     ' stem today is not counted. pgr(,,5) resets to 0 only when the internode
                     ' grows a daughter, and mortality fires when the count reaches BGpersist
                     ' exactly.
-                    If PIP(ispp, iind, 1) = 0 And iday >= GSend - 1 Then
+                    If PIP(ispp, iind, 1) = 0 And iday > GSend - 5 Then
                         'Add a year of the individual rhizome or root surviving without stems
                         pgr(ispp, iind, 5) = pgr(ispp, iind, 5) + 1
                         If pgr(ispp, iind, 5) = BGpersist Then
@@ -1008,7 +1008,7 @@ Partial Module MondrianMod1
                             ' PlantLitProp / 45 of the current stock per day. Example: 100 g with
                             ' PlantLitProp 0.9 drops 2 g. N leaves at the stock's C:N ratio.
                             ltrDVC = PIP(ispp, iind, 6) * PlantLitProp(ispp) / 45
-                            ltrDVN = ltrDVC / RatioC2Nstoocvr
+                            If RatioC2Nstoocvr > 0 Then ltrDVN = ltrDVC / RatioC2Nstoocvr Else ltrDVN = 0
                             ' Once the remainder would drop below 0.1, or on the last day before
                             ' GSstart, the whole stock falls. With daily calls, no dead stem is
                             ' carried into the growing season.

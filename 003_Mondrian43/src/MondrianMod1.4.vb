@@ -349,8 +349,8 @@ Partial Module MondrianMod1
         End If
         MSOMCdecomp *= MSOMAnFrac * MSOMAnmod + (1 - MSOMAnFrac)
         ' N mineralises at each pool's own C:N ratio.
-        MUCKNmin = MUCKCdecomp * GCP(ix, iy, 10) / GCP(ix, iy, 9)
-        MSOMNmin = MSOMCdecomp * GCP(ix, iy, 6) / GCP(ix, iy, 5)
+        If GCP(ix, iy, 9) > 0 Then MUCKNmin = MUCKCdecomp * GCP(ix, iy, 10) / GCP(ix, iy, 9) Else MUCKNmin = 0
+        If GCP(ix, iy, 5) > 0 Then MSOMNmin = MSOMCdecomp * GCP(ix, iy, 6) / GCP(ix, iy, 5) Else MSOMNmin = 0
 
         'litter decomposition rate set once a year from the litter mix
         If iday = GSstart - 1 Then
@@ -523,23 +523,23 @@ Partial Module MondrianMod1
         GCPEcheck(ix, iy)
 
         If AGLAnFrac < 0 Or AGLAnFrac > 1 Then
-            ErrCount = 1
+            ErrCount += 1
             ErrLast = 19
         End If
         If BGLAnFrac < 0 Or BGLAnFrac > 1 Then
-            ErrCount = 1
+            ErrCount += 1
             ErrLast = 19
         End If
         If MUCKAnFrac < 0 Or MUCKAnFrac > 1 Then
-            ErrCount = 1
+            ErrCount += 1
             ErrLast = 19
         End If
         If MSOMAnFrac < 0 Or MSOMAnFrac > 1 Then
-            ErrCount = 1
+            ErrCount += 1
             ErrLast = 19
         End If
         If AGLCdecomp < 0 Or BGLCdecomp < 0 Or MSOMCdecomp < 0 Or MUCKCdecomp < 0 Then
-            ErrCount = 1
+            ErrCount += 1
             ErrLast = 19
         End If
         If NH4AerFrac < 0 Or NH4AerFrac > 1 Or NO3AnFrac < 0 Or NO3AnFrac > 1 Then

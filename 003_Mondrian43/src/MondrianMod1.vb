@@ -451,10 +451,10 @@ Partial Module MondrianMod1
 
     Private Sub DistrRandom(ByVal isp As Int16, ByVal inumb As Int16, ByVal igen As Int16)
         Randomize()
-        ' The whole batch is refused when it could run past maxgenets, so nothing is partly
-        ' created. Example: igen 95, inumb 6 and maxgenets 100 give 101 > 100, so none are created
-        ' and error 18 is logged.
-        If igen + inumb > maxgenets Then
+        ' The whole batch is refused when its last genet would run past maxgenets, so nothing is
+        ' partly created. Example: igen 95, inumb 7 and maxgenets 100 end at 101 > 100, so none
+        ' are created and error 18 is logged.
+        If igen + inumb - 1 > maxgenets Then
             MsgBox("Mondrian tried to create more than " & maxgenets & " genets in species " & isp & ". The genets were not created and an error was logged.", MsgBoxStyle.OkOnly)
             ErrCount = ErrCount + 1
             ErrLast = 18
@@ -509,7 +509,6 @@ Partial Module MondrianMod1
                     pgr(isp, iind, 8) = 0
                     pgr(isp, iind, 9) = 0
                     pgr(isp, iind, 10) = 0
-                    Randomize()
                     ' The orientation angle is in radians, in [0, 6.28).
                     pga(isp, iind) = 6.28 * Rnd()
                 End If
@@ -523,7 +522,6 @@ Partial Module MondrianMod1
     ''' used.
     ''' </summary>
     Private Function NormDist() As Single
-        Randomize()
         ' rsq starts at 1 so the loop runs at least once.
         Dim rsq As Single = 1
         Dim v1, v2 As Single
