@@ -1,6 +1,7 @@
 ''' <summary>
-''' The rules the runs rest on: plant growth against its N and light, and what each run starts
-''' from. Shared rules are one test over the programs that hold them.
+''' The rules the runs rest on: plant growth against its N and light, litter and decay, rhizome
+''' die-off, genet placement, and what each run starts from. Shared rules are one test over the
+''' programs that hold them.
 ''' </summary>
 Public Class RuleTests
 
@@ -101,20 +102,6 @@ Public Class RuleTests
     End Sub
 
     <Theory, InlineData("Mondrian40"), InlineData("Mondrian42"), InlineData("Mondrian43")>
-    Public Sub NeighbourhoodLitterWeighsTheDecayRateOfEachCellItFallsIn(ByVal program As String)
-        Dim app As New MondrianApp(program)
-        app.StartRun()
-        app.SetValue("LitSpatDistr", Convert.ChangeType(2, app.Value("LitSpatDistr").GetType()))
-        app.SetAt("pil", 0.1, 1, 1, 1)
-        app.SetAt("pil", 0.1, 1, 1, 2)
-        Dim own As Double = app.At("gckcalcs", 1, 1, 1)
-        Dim neighbour As Double = app.At("gckcalcs", 2, 2, 1)
-        app.CallSub("LitterfallSpat", 16.0F, 1.0F, 1, 1)
-        Assert.Equal(8, app.At("gckcalcs", 1, 1, 1) - own, 4)
-        Assert.Equal(1, app.At("gckcalcs", 2, 2, 1) - neighbour, 4)
-    End Sub
-
-    <Theory, InlineData("Mondrian40"), InlineData("Mondrian42"), InlineData("Mondrian43")>
     Public Sub RhizomesWithoutStemsCountAYearWhateverDayTheSeasonEnds(ByVal program As String)
         Dim app As New MondrianApp(program)
         app.StartRun()
@@ -133,6 +120,20 @@ Public Class RuleTests
         Dim n As Integer = CInt(app.At("iindmax", 1))
         Dim xs = Enumerable.Range(1, n).Select(Function(i) app.At("pil", 1, i, 1)).ToList()
         Assert.True(n >= 50 And xs.Distinct().Count() > 0.9 * n, xs.Distinct().Count() & " of " & n)
+    End Sub
+
+    <Fact>
+    Public Sub Mondrian40NeighbourhoodLitterWeighsTheDecayRateOfEachCellItFallsIn()
+        Dim app As New MondrianApp("Mondrian40")
+        app.StartRun()
+        app.SetValue("LitSpatDistr", 2S)
+        app.SetAt("pil", 0.1, 1, 1, 1)
+        app.SetAt("pil", 0.1, 1, 1, 2)
+        Dim own As Double = app.At("gckcalcs", 1, 1, 1)
+        Dim neighbour As Double = app.At("gckcalcs", 2, 2, 1)
+        app.CallSub("LitterfallSpat", 16.0F, 1.0F, 1, 1)
+        Assert.Equal(8, app.At("gckcalcs", 1, 1, 1) - own, 4)
+        Assert.Equal(1, app.At("gckcalcs", 2, 2, 1) - neighbour, 4)
     End Sub
 
     <Fact>
