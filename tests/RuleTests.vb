@@ -119,7 +119,8 @@ Public Class RuleTests
         app.CallSub("DistrRandom", CShort(1), CShort(50), CShort(app.At("igenmax", 1) + 1))
         Dim n As Integer = CInt(app.At("iindmax", 1))
         Dim xs = Enumerable.Range(1, n).Select(Function(i) app.At("pil", 1, i, 1)).ToList()
-        Assert.True(n >= 50 And xs.Distinct().Count() > 0.9 * n, xs.Distinct().Count() & " of " & n)
+        Assert.True(n >= 50)
+        Assert.Equal(n, xs.Distinct().Count())
     End Sub
 
     <Fact>
