@@ -6,18 +6,18 @@ Partial Module MondrianMod1
 
         'Local Declarations:
         Dim i As Short
-        Dim k, ParaNum, PlantNum, PlantYear, PlantDay As Short
+        Dim k, ParaNum, PlantNum, ScenYear, ScenDay As Short
         Dim ParaStatus(600) As Short, ParaComments(600) As String
         Dim ParaOutFile, BatchOutFile As String : ParaOutFile = "" : BatchOutFile = ""
-        Dim PlusPlantFlag As Boolean
+        Dim EchoFlag As Boolean
         Dim SppInitPresent(5) As Short
         Dim PlantID As Short
 
         'open parameter file and output source file
         FileOpen(20, parafile, OpenMode.Input)
-        PlusPlantFlag = True
+        EchoFlag = True
         ' The flag is set True just above, so both echo files are always written.
-        If PlusPlantFlag Then ParaOutFile = outputfolder & "\MondrianParaOut.txt"
+        If EchoFlag Then ParaOutFile = outputfolder & "\MondrianParaOut.txt"
         ' OpenMode.Output replaces any existing file of that name.
         FileOpen(21, ParaOutFile, OpenMode.Output)
         FileOpen(22, seedfile, OpenMode.Input)
@@ -33,7 +33,7 @@ Partial Module MondrianMod1
             Input(20, ParaStatus(i))
             Input(20, ParaComments(i))
             Input(20, ParaValue(i))
-            If PlusPlantFlag = True Then
+            If EchoFlag = True Then
                 PrintLine(21, i, ParaStatus(i), " ", ParaComments(i), " ", ParaValue(i))
             End If
         Next
@@ -67,18 +67,18 @@ Partial Module MondrianMod1
         FileOpen(25, scenariofile, OpenMode.Input)
         Input(25, OutputComments(12))
         Input(25, OutputComments(13))
-        For PlantYear = 1 To 100
-            For PlantDay = 1 To 365
+        For ScenYear = 1 To 100
+            For ScenDay = 1 To 365
                 ' The year and day read from each row overwrite the loop counters, so each row is
                 ' stored at the position it names and the loops resume from there. Rows must
                 ' therefore run year 1 to 100 and day 1 to 365 in order; a row naming day 365
                 ' early ends that year's inner loop.
-                Input(25, PlantYear)
-                Input(25, PlantDay)
-                Input(25, Waterlvl(PlantYear, PlantDay))
-                Input(25, NH4NinputLand(PlantYear, PlantDay))
-                Input(25, NO3NinputLand(PlantYear, PlantDay))
-                Input(25, FlushProp(PlantYear, PlantDay))
+                Input(25, ScenYear)
+                Input(25, ScenDay)
+                Input(25, Waterlvl(ScenYear, ScenDay))
+                Input(25, NH4NinputLand(ScenYear, ScenDay))
+                Input(25, NO3NinputLand(ScenYear, ScenDay))
+                Input(25, FlushProp(ScenYear, ScenDay))
             Next
         Next
         FileClose(25)
@@ -88,7 +88,7 @@ Partial Module MondrianMod1
             FileOpen(23, batchfile, OpenMode.Input)
             Input(23, OutputComments(9))
             Input(23, OutputComments(10))
-            If PlusPlantFlag = True Then BatchOutFile = outputfolder & "\MondrianBatchOut.txt"
+            If EchoFlag = True Then BatchOutFile = outputfolder & "\MondrianBatchOut.txt"
             FileOpen(24, BatchOutFile, OpenMode.Output)
             Input(23, ninsubset)
             nLRParaChangVars = 15
@@ -97,7 +97,7 @@ Partial Module MondrianMod1
                 ' The first zero index ends the list; with no zero among the 15, all are used.
                 If LRParaChangeIndex(k) = 0 And nLRParaChangVars = 15 Then nLRParaChangVars = k - 1
             Next
-            If PlusPlantFlag = True Then
+            If EchoFlag = True Then
                 Print(24, ninsubset)
                 Print(24, " ")
                 For k = 1 To 15
@@ -111,7 +111,7 @@ Partial Module MondrianMod1
             For k = 1 To 15
                 Input(23, LRParaChangeName(k))
             Next
-            If PlusPlantFlag = True Then
+            If EchoFlag = True Then
                 Print(24, ParaNum)
                 Print(24, " ")
                 For k = 1 To 15
@@ -130,7 +130,7 @@ Partial Module MondrianMod1
                     Input(23, LRParaChangeVals(i, k))
                 Next
             Next
-            If PlusPlantFlag = True Then
+            If EchoFlag = True Then
                 For i = 1 To ninsubset
                     Print(24, i)
                     Print(24, " ")

@@ -25,7 +25,7 @@ Partial Module MondrianMod1
         Dim CNGCP3, CNGCP4 As Double
         Dim RNPratioNH4, RNPratioNO3 As Double
 
-11:     'Set variables
+        'Set variables
 
         ' The grid ratios are taken once, before the loop, so every cell is compared with the
         ' pools as they stood at the start of the call and not as earlier cells have changed them.
@@ -55,7 +55,7 @@ Partial Module MondrianMod1
                 GCP(ix, iy, 4) = GCP(ix, iy, 4) - NO3Trans
                 RNP(2) = RNP(2) + NO3Trans
                 Ntrans0 = Ntrans0 + NH4Trans + NO3Trans
-50:             'Check on positive values for all N pools
+                'Check on positive values for all N pools
                 ' A pool that goes slightly negative from rounding is set to zero without comment.
                 ' Only a deficit beyond 0.00002 counts as an error: ErrLast 1 for a grid-wide
                 ' pool, 3 for a cell pool.
@@ -96,32 +96,30 @@ Partial Module MondrianMod1
             ErrLast = 2
         End If
 
-17:     'Save for annual sum.
+        'Save for annual sum.
         NtransYr = NtransYr + Ntrans0 / GridArea
 
-99:     Return
     End Sub
 
 #End Region
 
 #Region "NutrientExport Subsection"
     Private Sub NutrientExport(ByVal iyr As Short, ByVal iday As Short)
-        Dim WtFlDiffN As Single 'Quantity of NH4 N dissolved in the water that leaves as plug scale flushing of lake water each day (diffusive version)
-        Dim WtFlDiffP As Single 'Quantity of NO3 N dissolved in the water that leaves as plug scale flushing of lake water each day (diffusive version)
+        Dim WtFlDiffNH4 As Single 'Quantity of NH4 N dissolved in the water that leaves as plug scale flushing of lake water each day (diffusive version)
+        Dim WtFlDiffNO3 As Single 'Quantity of NO3 N dissolved in the water that leaves as plug scale flushing of lake water each day (diffusive version)
 
-11:     'Diffusive mass flux of nutrients from the cell into flowing cell-scale surface water (plug) and flushing out of the cell
+        'Diffusive mass flux of nutrients from the cell into flowing cell-scale surface water (plug) and flushing out of the cell
         ' Each grid-wide pool loses the same proportion, FlushProp for the day times
         ' FlushPropMult. Example: RNP(1) = 10 with FlushProp 0.05 and FlushPropMult 2 exports 1 g.
         ' The loss is booked as negative on EcosNinout, matching that variable's sign rule.
-        WtFlDiffN = RNP(1) * FlushProp(iyr, iday) * FlushPropMult
-        RNP(1) = RNP(1) - WtFlDiffN
-        WtFlDiffP = RNP(2) * FlushProp(iyr, iday) * FlushPropMult
-        RNP(2) = RNP(2) - WtFlDiffP
-        NH4NhydexpYr = NH4NhydexpYr + WtFlDiffN / GridArea
-        NO3NhydexpYr = NO3NhydexpYr + WtFlDiffP / GridArea
-        EcosNinout = EcosNinout - WtFlDiffN - WtFlDiffP
+        WtFlDiffNH4 = RNP(1) * FlushProp(iyr, iday) * FlushPropMult
+        RNP(1) = RNP(1) - WtFlDiffNH4
+        WtFlDiffNO3 = RNP(2) * FlushProp(iyr, iday) * FlushPropMult
+        RNP(2) = RNP(2) - WtFlDiffNO3
+        NH4NhydexpYr = NH4NhydexpYr + WtFlDiffNH4 / GridArea
+        NO3NhydexpYr = NO3NhydexpYr + WtFlDiffNO3 / GridArea
+        EcosNinout = EcosNinout - WtFlDiffNH4 - WtFlDiffNO3
 
-99:     Return
     End Sub
 
 #End Region
@@ -147,9 +145,9 @@ Partial Module MondrianMod1
         Dim NH4uptakeGCind, NO3uptakeGCind As Single 'NH4 and NO3 uptake by an individual rhizome, g N
         Dim NH4uptakeTot, NO3uptakeTot As Single 'Running sums of NH4 and NO3 uptake for this call, g N m^-2
 
-        Dim NtotGC, NHstoocvprop, NuptakeBaseProp As Single 'Total N in the grid cell, NH4 proportion of it, and proportion of the potential uptake that can be met
+        Dim NtotGC, NH4Prop, NuptakeBaseProp As Single 'Total N in the grid cell, NH4 proportion of it, and proportion of the potential uptake that can be met
 
-31:     'Calculate the potential N uptake of each individual rhizome in each grid cell
+        'Calculate the potential N uptake of each individual rhizome in each grid cell
         ' ReDim clears the potentials on every call. The indices run over species 1 to 5 and
         ' individuals up to maxindivs, so iindmax must never exceed maxindivs.
         ReDim NuptakePot(5, maxindivs)
@@ -191,9 +189,9 @@ Partial Module MondrianMod1
                 NtotGC = GCP(ix, iy, 3) + GCP(ix, iy, 4)
                 'Chose to compete for N based on relative N concentration 
                 If NtotGC <> 0 Then
-                    NHstoocvprop = GCP(ix, iy, 3) / (GCP(ix, iy, 3) + GCP(ix, iy, 4))
+                    NH4Prop = GCP(ix, iy, 3) / (GCP(ix, iy, 3) + GCP(ix, iy, 4))
                 Else
-                    NHstoocvprop = 0
+                    NH4Prop = 0
                 End If
                 'Depending on total N uptake potential by individuals when compared to the grid cell total N, calculate total N uptake for all individuals
                 If NuptakeBase > NtotGC * 0.9 Then
@@ -214,7 +212,7 @@ Partial Module MondrianMod1
                             If Int(pil(ispp, iind, 1) / s) + 1 = ix And Int(pil(ispp, iind, 2) / s) + 1 = iy Then
                                 'Real uptake in g m-2 of grid cell surface area added to plant belowground N pools
                                 'Adds in uptake of NH4 mass to belowground tissue
-                                NH4uptakeGCind = NuptakeBaseProp * NHstoocvprop * NuptakePot(ispp, iind)
+                                NH4uptakeGCind = NuptakeBaseProp * NH4Prop * NuptakePot(ispp, iind)
                                 If GCP(ix, iy, 3) < 0 Then
                                     If GCP(ix, iy, 3) < -0.00001 Then
                                         ErrCount = ErrCount + 1
@@ -235,7 +233,7 @@ Partial Module MondrianMod1
                                     ErrLast = 3
                                 End If
                                 'Adds in uptake of NO3 mass to belowground tissue
-                                NO3uptakeGCind = NuptakeBaseProp * (1 - NHstoocvprop) * NuptakePot(ispp, iind)
+                                NO3uptakeGCind = NuptakeBaseProp * (1 - NH4Prop) * NuptakePot(ispp, iind)
                                 If GCP(ix, iy, 4) < 0 Then
                                     If GCP(ix, iy, 4) < -0.00001 Then
                                         ErrCount = ErrCount + 1
@@ -274,7 +272,6 @@ Partial Module MondrianMod1
         NH4NUptakeYr = NH4NUptakeYr + NH4uptakeTot
         NO3NUptakeYr = NO3NUptakeYr + NO3uptakeTot
 
-99:     Return
     End Sub
 
 #End Region
@@ -294,11 +291,11 @@ Partial Module MondrianMod1
         Dim AGEstCTesta As Boolean 'True = There is enough carbon to establish a new aboveground stem.
         Dim AGEstNtesta As Boolean 'True = There is enough nitrogen to establish a new aboveground stem.
 
-30:     'Deal with each rhizome internode species by species to try to establish an aboveground stem.
+        'Deal with each rhizome internode species by species to try to establish an aboveground stem.
         ispp = 1
         Do While ispp <= 5
             For iind = 1 To iindmax(ispp)
-31:             'Now, test for ALL conditions as to whether plant stem establishment is possible
+                'Now, test for ALL conditions as to whether plant stem establishment is possible
                 'The internode has belowground carbon, but no live or dead aboveground stem.
                 If PIP(ispp, iind, 3) > 0 And PIP(ispp, iind, 1) = 0 And PIP(ispp, iind, 6) = 0 Then
                     ix = CShort(Int(pil(ispp, iind, 1) / s) + 1)
@@ -407,7 +404,6 @@ Partial Module MondrianMod1
             ispp = ispp + 1
         Loop
 
-99:     Return
     End Sub
 
 #End Region
@@ -424,7 +420,7 @@ Partial Module MondrianMod1
         ' and 50 need 130 g C and 4.6 g N.
         AGEstNtest = False
 
-12:     'Test Carbon and Nitrogen sufficiency to establish a new stem
+        'Test Carbon and Nitrogen sufficiency to establish a new stem
 
         'Need enough carbon reserve for full canopy bio.
         If PIP(ispp, iind, 3) >= PropBGCNneed * maxPlantAGC(ispp) + 0.1 * maxPlantBGC(ispp) Then
@@ -437,12 +433,11 @@ Partial Module MondrianMod1
         ' Only single-resource shortfalls are counted: slot 2 when C suffices but N does not, and
         ' slot 3 when N suffices but C does not. A failure of both is not counted.
         If AGEstCTest = True And AGEstNtest = False Then
-16:         LFASpp(ispp, 2) = LFASpp(ispp, 2) + 1
+            LFASpp(ispp, 2) = LFASpp(ispp, 2) + 1
         ElseIf AGEstCTest = False And AGEstNtest = True Then
-18:         LFASpp(ispp, 3) = LFASpp(ispp, 3) + 1
+            LFASpp(ispp, 3) = LFASpp(ispp, 3) + 1
         End If
 
-99:     Return
     End Sub
 
 #End Region
@@ -451,23 +446,23 @@ Partial Module MondrianMod1
     Private Sub AGStemCreate(ByVal ispp As Short, ByVal iind As Integer, ByVal PropBGCNneed As Single)
         'This subroutine actually moves biomass for establishment of an aboveground tissue and shows that establishment occured.
 
-        Dim StoocForNewA As Single 'Initial AG biomass of stem, A (carbon)
-        Dim StoocForNewC As Single 'Initial AG nitrogen of stem
+        Dim NewStemC As Single 'Initial AG biomass of stem, A (carbon)
+        Dim NewStemN As Single 'Initial AG nitrogen of stem
 
-11:     'Move the carbon of the new stem from the belowground pool.
-        StoocForNewA = PropBGCNneed * maxPlantAGC(ispp)
+        'Move the carbon of the new stem from the belowground pool.
+        NewStemC = PropBGCNneed * maxPlantAGC(ispp)
         ' The stem is set, not added to, because a stem is only created where PIP(,,1) is zero.
         ' The test also required an extra 10% of maxPlantBGC, so at least that much belowground C
         ' remains after the move.
-        PIP(ispp, iind, 1) = StoocForNewA 'Add biomass to initial growing veg stem condition.
-        PIP(ispp, iind, 3) = PIP(ispp, iind, 3) - StoocForNewA
+        PIP(ispp, iind, 1) = NewStemC 'Add biomass to initial growing veg stem condition.
+        PIP(ispp, iind, 3) = PIP(ispp, iind, 3) - NewStemC
 
-15:     'Find initial N stoc from the C stoc.
+        'Find initial N stock from the C stock.
         ' N moves at the initial aboveground C:N ratio; for example, 100 g C at 25 carries 4 g N.
         ' The N test has already ensured this much is available.
-        StoocForNewC = StoocForNewA / initAGCNrat(ispp)
+        NewStemN = NewStemC / initAGCNrat(ispp)
 
-17:     'The new stem should start without aboveground nitrogen.
+        'The new stem should start without aboveground nitrogen.
         ' Leftover aboveground N below 0.000001 is treated as rounding and cleared. Anything
         ' larger counts as error 5 and is then overwritten anyway.
         If PIP(ispp, iind, 2) > 0 Then
@@ -479,13 +474,12 @@ Partial Module MondrianMod1
                 ErrLast = 5
             End If
         End If
-        PIP(ispp, iind, 2) = StoocForNewC 'Add increase to the initial Nitrogen stock at the time of growth's onset
-        PIP(ispp, iind, 4) = PIP(ispp, iind, 4) - StoocForNewC
+        PIP(ispp, iind, 2) = NewStemN 'Add increase to the initial Nitrogen stock at the time of growth's onset
+        PIP(ispp, iind, 4) = PIP(ispp, iind, 4) - NewStemN
 
-18:     'Count the establishment for the species
+        'Count the establishment for the species
         LFASpp(ispp, 4) = LFASpp(ispp, 4) + 1
 
-99:     Return
     End Sub
 
 #End Region
@@ -516,18 +510,15 @@ Partial Module MondrianMod1
 
         'If there is extra C in the parent to cover this loss, then give it, up to the desired level.
         If ParMinChoiceC > 0 Then
-15:
             PIP(ispp, iindp, 3) = PIP(ispp, iindp, 3) - ParMinChoiceC
             PIP(ispp, iind, 3) = PIP(ispp, iind, 3) + ParMinChoiceC
         End If
 
         'If there is extra N in the parent to cover this loss, then give it, up to the desired level.
         If ParMinChoiceN > 0 Then
-16:
             PIP(ispp, iindp, 4) = PIP(ispp, iindp, 4) - ParMinChoiceN
             PIP(ispp, iind, 4) = PIP(ispp, iind, 4) + ParMinChoiceN
         End If
-99:     Return
     End Sub
 
 #End Region
@@ -647,11 +638,11 @@ Partial Module MondrianMod1
         Dim AGBio As Double 'Parameter values at iday coming into this routine
         Dim DVbio As Single
 
-11:     'Assign Variables
+        'Assign Variables
         AGBio = PIP(ispp, iind, 1)
         DVbio = PIP(ispp, iind, 6)
 
-12:     Phgt(ispp, iind) = AlloBioHgtA(ispp) * ((AGBio + DVbio) / cconcTissue) ^ AlloBioHgtB(ispp)
+        Phgt(ispp, iind) = AlloBioHgtA(ispp) * ((AGBio + DVbio) / cconcTissue) ^ AlloBioHgtB(ispp)
         ' Height uses live plus standing dead C, converted to biomass with cconcTissue. Example:
         ' 45 g C at 0.45 is 100 g, and AlloBioHgtA 0.1 with AlloBioHgtB 0.5 gives a height of 1.0.
         ' Any result above 4 is held at 4. This must rerun after PIP(,,1) or PIP(,,6) changes,
@@ -660,7 +651,6 @@ Partial Module MondrianMod1
             Phgt(ispp, iind) = 4
         End If
 
-99:     Return
     End Sub
 
 #End Region
@@ -677,7 +667,6 @@ Partial Module MondrianMod1
         TotalHgt = Phgt(ispp, iind)
 
 
-11:
         ' Cutting removes the share of the stem above the cut height, taken equally from live and
         ' dead C. N goes at each tissue's own N:C ratio. Example: cutting a 2.0 tall stem at 0.5
         ' removes 75% of its C. A stem no taller than the cut height gets zeros in all four
@@ -685,12 +674,12 @@ Partial Module MondrianMod1
         If BioCutHeight < TotalHgt Then
             BioCutLitAGC = PIP(ispp, iind, 1) * (1 - BioCutHeight / TotalHgt)
             BioCutLitSDC = PIP(ispp, iind, 6) * (1 - BioCutHeight / TotalHgt)
-12:         If PIP(ispp, iind, 1) > 0 Then
+            If PIP(ispp, iind, 1) > 0 Then
                 BioCutLitAGN = BioCutLitAGC * PIP(ispp, iind, 2) / PIP(ispp, iind, 1)
             Else
                 BioCutLitAGN = 0
             End If
-13:         If PIP(ispp, iind, 6) > 0 Then
+            If PIP(ispp, iind, 6) > 0 Then
                 BioCutLitSDN = BioCutLitSDC * PIP(ispp, iind, 7) / PIP(ispp, iind, 6)
             Else
                 BioCutLitSDN = 0
@@ -702,7 +691,6 @@ Partial Module MondrianMod1
             BioCutLitSDN = 0
         End If
 
-99:     Return
     End Sub
 
 
@@ -719,12 +707,11 @@ Partial Module MondrianMod1
         'Local Variables
         Dim ispp As Short 'ispp = Plant species number
         Dim iindnew, iind As Integer 'New and existing rhizome internode numbers
-        Dim BudBio, BudBioNow As Single 'Aboveground C and N of the stem on the internode
-        Dim BudBudN, BudBudNNow As Single 'Belowground C and N of the internode
+        Dim BudAGC As Single 'Aboveground C of the stem on the internode
+        Dim BudBGC, BudBGN As Single 'Belowground C and N of the internode
         Dim Transthreshcost As Single 'Energetic expense incurred by the parent internode when transferring C resources to build a new daughter internode.
         Dim openspot As Boolean 'True if there is room in the arrays for a new rhizome internode
 
-41:
         'Any Beginning C storage in the new rhizome will come from C already stocked in the parent rhizome internode.
         For ispp = 1 To 5
             ' Only emergent clonal species branch here; every other species adds error 12 on each
@@ -733,11 +720,10 @@ Partial Module MondrianMod1
                 ' A For loop reads its end value once, so internodes created during this call are
                 ' not visited until the next call.
                 For iind = 1 To iindmax(ispp)
-                    BudBio = PIP(ispp, iind, 1)
-                    If BudBio > 0 Then
-                        BudBioNow = PIP(ispp, iind, 2)
-                        BudBudN = PIP(ispp, iind, 3)  'Belowground C of the internode
-                        BudBudNNow = PIP(ispp, iind, 4)  'Belowground N of the internode
+                    BudAGC = PIP(ispp, iind, 1)
+                    If BudAGC > 0 Then
+                        BudBGC = PIP(ispp, iind, 3)  'Belowground C of the internode
+                        BudBGN = PIP(ispp, iind, 4)  'Belowground N of the internode
                         ' The construction cost scales with the internode's characteristic length.
                         ' Example: CIDistCostParm 0.001, maxPlantBGC 300 and cidist 10 cost 3 g C.
                         Transthreshcost = CIDistCostParm * maxPlantBGC(ispp) * cidist(ispp)
@@ -746,7 +732,7 @@ Partial Module MondrianMod1
                         ' than its retained C. N is tested the same way, without a cost. Example:
                         ' maxPlantBGC 300, rhizAllocCProp 0.1, rhizRetCProp 0.2 and a cost of 3
                         ' require more than 93 g C, and at ratio 50 more than 1.8 g N.
-                        If (BudBudN - rhizAllocCProp(ispp) * maxPlantBGC(ispp) - Transthreshcost > maxPlantBGC(ispp) * rhizRetCProp(ispp)) And (BudBudNNow - rhizAllocCProp(ispp) * maxPlantBGC(ispp) / initBGCNrat(ispp) > maxPlantBGC(ispp) / initBGCNrat(ispp) * rhizRetCProp(ispp)) Then
+                        If (BudBGC - rhizAllocCProp(ispp) * maxPlantBGC(ispp) - Transthreshcost > maxPlantBGC(ispp) * rhizRetCProp(ispp)) And (BudBGN - rhizAllocCProp(ispp) * maxPlantBGC(ispp) / initBGCNrat(ispp) > maxPlantBGC(ispp) / initBGCNrat(ispp) * rhizRetCProp(ispp)) Then
                             'Start a new bud and send it off in another direction - bud to shoot and rhiz internode connection.
                             If (pgr(ispp, iind, 3) = 0) Then
                                 'The internode has not grown a daughter yet.
@@ -759,15 +745,15 @@ Partial Module MondrianMod1
                                 ' This is counted even when the arrays were full and no internode
                                 ' was made.
                                 LFASpp(ispp, 9) = LFASpp(ispp, 9) + 1
-10420:                          Randomize()
+                                Randomize()
                                 ' A transmission branch needs ClonalBranching and a draw below
                                 ' TbranchProb. The reserve test is repeated because the first
                                 ' daughter has already drawn down the parent.
                                 If ClonalBranching And Rnd() < TbranchProb(ispp) Then
                                     'if yes branch rhizome event occurs, check to see if there are enough resources (again) and if not, forget it. Do need to recalculate reserve resources after first branch event.
-                                    BudBudN = PIP(ispp, iind, 3)
-                                    BudBudNNow = PIP(ispp, iind, 4)
-                                    If (BudBudN - rhizAllocCProp(ispp) * maxPlantBGC(ispp) - Transthreshcost > maxPlantBGC(ispp) * rhizRetCProp(ispp)) And (BudBudNNow - rhizAllocCProp(ispp) * maxPlantBGC(ispp) / initBGCNrat(ispp) > maxPlantBGC(ispp) / initBGCNrat(ispp) * rhizRetCProp(ispp)) Then
+                                    BudBGC = PIP(ispp, iind, 3)
+                                    BudBGN = PIP(ispp, iind, 4)
+                                    If (BudBGC - rhizAllocCProp(ispp) * maxPlantBGC(ispp) - Transthreshcost > maxPlantBGC(ispp) * rhizRetCProp(ispp)) And (BudBGN - rhizAllocCProp(ispp) * maxPlantBGC(ispp) / initBGCNrat(ispp) > maxPlantBGC(ispp) / initBGCNrat(ispp) * rhizRetCProp(ispp)) Then
                                         'iind is definitely the existing bud iindnew is definitely the new
                                         iindnew = 0
                                         openspot = False
@@ -783,9 +769,9 @@ Partial Module MondrianMod1
                                 ' branch, again after a fresh reserve test.
                                 If ClonalBranching And Rnd() < LbranchProb(ispp) Then
                                     'if yes branch lead rhizome event occurs, check to see if there are enough resources (again) and if not, forget it.
-                                    BudBudN = PIP(ispp, iind, 3)
-                                    BudBudNNow = PIP(ispp, iind, 4)
-                                    If (BudBudN - rhizAllocCProp(ispp) * maxPlantBGC(ispp) - Transthreshcost > maxPlantBGC(ispp) * rhizRetCProp(ispp)) And (BudBudNNow - rhizAllocCProp(ispp) * maxPlantBGC(ispp) / initBGCNrat(ispp) > maxPlantBGC(ispp) / initBGCNrat(ispp) * rhizRetCProp(ispp)) Then
+                                    BudBGC = PIP(ispp, iind, 3)
+                                    BudBGN = PIP(ispp, iind, 4)
+                                    If (BudBGC - rhizAllocCProp(ispp) * maxPlantBGC(ispp) - Transthreshcost > maxPlantBGC(ispp) * rhizRetCProp(ispp)) And (BudBGN - rhizAllocCProp(ispp) * maxPlantBGC(ispp) / initBGCNrat(ispp) > maxPlantBGC(ispp) / initBGCNrat(ispp) * rhizRetCProp(ispp)) Then
                                         'iind is definitely the existing bud iindnew is definitely the new
                                         iindnew = 0
                                         openspot = False
@@ -806,9 +792,6 @@ Partial Module MondrianMod1
             End If
         Next
 
-99:
-
-        Return
     End Sub
 
 #End Region
@@ -821,8 +804,9 @@ Partial Module MondrianMod1
         'Growth arrays are adjusted for both the daughter internode and parent tissues.
 
         'Local Variables
-        Dim Adjthet As Short 'Adjusted direct
-        Dim DirectChangeA, DirectChangeC As Single 'Pythagorean Changes in direction (x and y dimensions) from one rhizome to next.
+        Dim TurnSign As Short 'Sign of the turn, 1 or -1
+        Dim AngleChange As Single 'Change in growth angle from the parent internode
+        Dim DirectChangeX, DirectChangeY As Single 'Pythagorean Changes in direction (x and y dimensions) from one rhizome to next.
         Dim endx, endy As Single 'Final changed x and y grid location, in C continuous coordinates. This becomes the next rhizome's pil values.
         Dim excessx, excessy As Single 'Difference between a location above the max grid number and the max grid number.
 
@@ -841,27 +825,27 @@ Partial Module MondrianMod1
         End If
 
         'Change direction and make a new location.
-        Adjthet = 1
+        TurnSign = 1
         Randomize()
         If Rnd() < 0.5 Then
-            Adjthet = -1
+            TurnSign = -1
         End If
         ' The turn has a random size up to MaxVRangle(ispp) and a random sign, and it is added to
         ' the parent's angle. The step is then one cidist along the new angle.
-        DirectChangeA = Adjthet * MaxVRangle(ispp) * Rnd()
+        AngleChange = TurnSign * MaxVRangle(ispp) * Rnd()
         'The new internode's growth angle is the parent's angle plus a random change.
-        pga(ispp, iindnew) = pga(ispp, iind) + DirectChangeA
-        DirectChangeC = cidist(ispp) * Math.Cos(pga(ispp, iindnew))
-15:     DirectChangeA = cidist(ispp) * Math.Sin(pga(ispp, iindnew)) 'Was A now C
-        endx = pil(ispp, iind, 1) + DirectChangeC
-        endy = pil(ispp, iind, 2) + DirectChangeA
+        pga(ispp, iindnew) = pga(ispp, iind) + AngleChange
+        DirectChangeX = cidist(ispp) * Math.Cos(pga(ispp, iindnew))
+        DirectChangeY = cidist(ispp) * Math.Sin(pga(ispp, iindnew))
+        endx = pil(ispp, iind, 1) + DirectChangeX
+        endy = pil(ispp, iind, 2) + DirectChangeY
         ' The grid wraps at its edges. Example: GridixMax 10 and s 2 give a width of 20, so x = 21
         ' becomes 1 and x = -3 becomes 17. Only one width is added or removed, so cidist must be
         ' shorter than the grid's width and height. pgr(,,2) = 1 marks a daughter that was placed
         ' by wrapping.
         excessx = endx - GridixMax * s
         'If computed x-coordinate is less than zero, or beyond the grid, wrap it back into the grid at the other side of the surface.
-21:     pgr(ispp, iindnew, 2) = 0
+        pgr(ispp, iindnew, 2) = 0
         If endx < 0 Then
             endx = (GridixMax * s) + endx
             pgr(ispp, iindnew, 2) = 1
@@ -891,7 +875,7 @@ Partial Module MondrianMod1
         pgr(ispp, iind, 4) = 0
         pgr(ispp, iind, 5) = 0
 
-26:     pgr(ispp, iindnew, 6) = iind
+        pgr(ispp, iindnew, 6) = iind
         ' The ancestor list shifts by one. The parent becomes the first ancestor, and the parent's
         ' first four ancestors become the daughter's second to fifth. The parent's fifth is
         ' dropped, which is why parent subsidy can reach at most five levels.
@@ -900,7 +884,6 @@ Partial Module MondrianMod1
         pgr(ispp, iindnew, 9) = pgr(ispp, iind, 8)
         pgr(ispp, iindnew, 10) = pgr(ispp, iind, 9)
 
-99:     Return
     End Sub
 
 #End Region
@@ -930,7 +913,6 @@ Partial Module MondrianMod1
             iindmax(ispp) = iindmax(ispp) + 1
         End If
 
-99:     Return
     End Sub
 
 #End Region
@@ -944,29 +926,27 @@ Partial Module MondrianMod1
         'Locals
         Dim iind As Integer
         Dim ispp As Short
-        Dim ltrDVC, ltrDVN, RatioC2Nstoocvr As Single
+        Dim ltrDVC, ltrDVN, RatioC2NDV As Single
         Dim BioCutLitAGC, BioCutLitSDC, BioCutLitAGN, BioCutLitSDN As Single 'Biomass C and N cut by the biomass cutting treatment.
-        Dim Bcidehonorctrl As Single
-        Dim BurnHytempA, BurnHytempB, BurnHytempC, BurnHytempD, BurnHytempE, BurnHytempF, BurnHytempCtoRoot, BurnHytempNtoRoot As Single 'Temporary values of the burn treatment.
+        Dim HbcideMaxHgt As Single
+        Dim BurnHytempA, BurnHytempB, BurnHytempC, BurnHytempD, BurnHytempE, BurnHytempF, BurnHytempNVol, BurnHytempNtoRoot As Single 'Temporary values of the burn treatment.
         Dim BurnCLoss, BurnLitC, BurnLitN As Single 'C removed by fire, and C and N of burn top removal that falls as litter
 
-11:     'Multiple possible causes of litterfall and dead stem tissue; set beginning variables.
+        'Multiple possible causes of litterfall and dead stem tissue; set beginning variables.
 
-41:
         If Hbcide = True Then
             'Tallest stem height, used as the reference for herbicide mortality.
-            Bcidehonorctrl = 0
+            HbcideMaxHgt = 0
             ispp = 1
             Do While ispp <= 5
                 For iind = 1 To iindmax(ispp)
-                    If Phgt(ispp, iind) > Bcidehonorctrl Then
-                        Bcidehonorctrl = Phgt(ispp, iind)
+                    If Phgt(ispp, iind) > HbcideMaxHgt Then
+                        HbcideMaxHgt = Phgt(ispp, iind)
                     End If
                 Next
                 ispp = ispp + 1
             Loop
         End If
-51:
         If BurnTr = True Then
             ' The burn height is the unburned part of the average live canopy. Water protects
             ' stems: when the water level is above the burn height plus the muck depth, the burn
@@ -977,19 +957,19 @@ Partial Module MondrianMod1
                 BurnTrHeight = Waterlvl(iyr, iday) - MUCKThicknessAvg
             End If
         End If
-21:     ispp = 1
+        ispp = 1
         Do While ispp <= 5
             ' Only emergent clonal species are processed; any other type adds error 8 on each
             ' call.
             If PlantType(ispp) = 1 Then
                 If iday >= 60 And iday < GSstart Then
                     'For the right time of yr I do the DV bio conversion to litter
-12:                 For iind = 1 To iindmax(ispp)
+                    For iind = 1 To iindmax(ispp)
                         If PIP(ispp, iind, 6) > 0 Then  'If DVbio has a nonzero value at all
                             If PIP(ispp, iind, 7) > 0 Then
-                                RatioC2Nstoocvr = PIP(ispp, iind, 6) / PIP(ispp, iind, 7)
+                                RatioC2NDV = PIP(ispp, iind, 6) / PIP(ispp, iind, 7)
                             Else
-                                RatioC2Nstoocvr = 0
+                                RatioC2NDV = 0
                                 If PIP(ispp, iind, 7) = 0 Then
                                     ErrCount = ErrCount + 1
                                     ErrLast = 7
@@ -1008,7 +988,7 @@ Partial Module MondrianMod1
                             ' PlantLitProp / 45 of the current stock per day. Example: 100 g with
                             ' PlantLitProp 0.9 drops 2 g. N leaves at the stock's C:N ratio.
                             ltrDVC = PIP(ispp, iind, 6) * PlantLitProp(ispp) / 45
-                            If RatioC2Nstoocvr > 0 Then ltrDVN = ltrDVC / RatioC2Nstoocvr Else ltrDVN = 0
+                            If RatioC2NDV > 0 Then ltrDVN = ltrDVC / RatioC2NDV Else ltrDVN = 0
                             ' Once the remainder would drop below 0.1, or on the last day before
                             ' GSstart, the whole stock falls. With daily calls, no dead stem is
                             ' carried into the growing season.
@@ -1047,8 +1027,8 @@ Partial Module MondrianMod1
                             If BioCutRemoval = 0 Then
                                 Call LitterfallSpat(BioCutLitAGC, BioCutLitAGN, ispp, iind)
                             Else
-                                EcosCinout = EcosCinout + -(BioCutLitAGC)
-                                EcosNinout = EcosNinout + -(BioCutLitAGN)
+                                EcosCinout = EcosCinout - BioCutLitAGC
+                                EcosNinout = EcosNinout - BioCutLitAGN
                             End If
                             PIP(ispp, iind, 1) = PIP(ispp, iind, 1) - BioCutLitAGC
                             PIP(ispp, iind, 2) = PIP(ispp, iind, 2) - BioCutLitAGN
@@ -1057,8 +1037,8 @@ Partial Module MondrianMod1
                             If BioCutRemoval = 0 Then
                                 Call LitterfallSpat(BioCutLitSDC, BioCutLitSDN, ispp, iind)
                             Else
-                                EcosCinout = EcosCinout + -(BioCutLitSDC)
-                                EcosNinout = EcosNinout + -(BioCutLitSDN)
+                                EcosCinout = EcosCinout - BioCutLitSDC
+                                EcosNinout = EcosNinout - BioCutLitSDN
                             End If
                             PIP(ispp, iind, 6) = PIP(ispp, iind, 6) - BioCutLitSDC
                             PIP(ispp, iind, 7) = PIP(ispp, iind, 7) - BioCutLitSDN
@@ -1070,14 +1050,14 @@ Partial Module MondrianMod1
                         End If
                     Next
                 End If
-31:             If Hbcide = True Then
+                If Hbcide = True Then
                     'Stems tall enough relative to the tallest stem are killed: live aboveground tissue becomes dead stem, and the belowground tissue dies.
                     For iind = 1 To iindmax(ispp)
                         ' A stem dies when its height exceeds (tallest - HbcidePen) / 0.9.
                         ' Example: a tallest stem of 2.0 and HbcidePen 0.4 give 1.78, so stems
                         ' over 1.78 die. The threshold falls below the tallest stem only when
                         ' HbcidePen is more than 10% of its height.
-                        If Phgt(ispp, iind) > (Bcidehonorctrl - HbcidePen) / 0.9 Then
+                        If Phgt(ispp, iind) > (HbcideMaxHgt - HbcidePen) / 0.9 Then
                             ' Live aboveground C and N become standing dead before BGMortality
                             ' runs, so they later leave the plant through the dead-stem
                             ' litterfall.
@@ -1091,7 +1071,7 @@ Partial Module MondrianMod1
                 End If
                 If BurnTr = True Then
                     'Live stems above the burn height are partly volatilized and partly fall as litter; dead stems above the burn height are volatilized.
-13:                 For iind = 1 To iindmax(ispp)
+                    For iind = 1 To iindmax(ispp)
                         BurnHytempF = Phgt(ispp, iind)
                         BurnHytempA = PIP(ispp, iind, 1)
                         BurnHytempB = PIP(ispp, iind, 2)
@@ -1125,9 +1105,8 @@ Partial Module MondrianMod1
                             BurnLitC = BurnHytempE * BurnHytempA  'g m-2, live C that falls as litter
                             ' N of the burned tissue is taken at the live tissue's N:C ratio.
                             ' BurnTrNVol of it is volatilized and leaves the ecosystem; the rest
-                            ' goes to RNP(1) as plant-available N. Despite its name,
-                            ' BurnHytempCtoRoot holds N.
-                            BurnHytempCtoRoot = BurnTrNVol * BurnCLoss * BurnHytempB / BurnHytempA 'N volatilized by fire
+                            ' goes to RNP(1) as plant-available N.
+                            BurnHytempNVol = BurnTrNVol * BurnCLoss * BurnHytempB / BurnHytempA 'N volatilized by fire
                             BurnHytempNtoRoot = (1 - BurnTrNVol) * BurnCLoss * BurnHytempB / BurnHytempA 'N of burned tissue made available to plants
                             Try
                                 BurnLitN = BurnLitC * BurnHytempB / BurnHytempA
@@ -1144,7 +1123,7 @@ Partial Module MondrianMod1
                                 End If
                             End If
                             PIP(ispp, iind, 1) = PIP(ispp, iind, 1) - BurnCLoss - BurnLitC
-                            PIP(ispp, iind, 2) = PIP(ispp, iind, 2) - BurnHytempCtoRoot - BurnHytempNtoRoot - BurnLitN
+                            PIP(ispp, iind, 2) = PIP(ispp, iind, 2) - BurnHytempNVol - BurnHytempNtoRoot - BurnLitN
                             CAGltrfallDay = CAGltrfallDay + (BurnLitC / GridArea)  'g m-2 day-1
                             NAGltrfallDay = NAGltrfallDay + (BurnLitN / GridArea)  'g m-2 day-1
                         ElseIf PIP(ispp, iind, 6) > 0 Then
@@ -1164,14 +1143,14 @@ Partial Module MondrianMod1
                             End If
                             BurnHytempD = BurnHytempC
                             BurnCLoss = BurnHytempD * PIP(ispp, iind, 6)  'g m-2, dead stem C removed by fire
-                            BurnHytempCtoRoot = BurnTrNVol * BurnCLoss * PIP(ispp, iind, 7) / PIP(ispp, iind, 6) 'N volatilized by fire
+                            BurnHytempNVol = BurnTrNVol * BurnCLoss * PIP(ispp, iind, 7) / PIP(ispp, iind, 6) 'N volatilized by fire
                             BurnHytempNtoRoot = (1 - BurnTrNVol) * BurnCLoss * PIP(ispp, iind, 7) / PIP(ispp, iind, 6)
                             PIP(ispp, iind, 6) = PIP(ispp, iind, 6) - BurnCLoss
-                            PIP(ispp, iind, 7) = PIP(ispp, iind, 7) - BurnHytempCtoRoot - BurnHytempNtoRoot
+                            PIP(ispp, iind, 7) = PIP(ispp, iind, 7) - BurnHytempNVol - BurnHytempNtoRoot
                         Else
                             BurnHytempNtoRoot = 0
                             BurnCLoss = 0
-                            BurnHytempCtoRoot = 0
+                            BurnHytempNVol = 0
                         End If
                         ' This runs for every individual; those with nothing to burn carry zeros
                         ' from the branch above. Burned C and volatilized N are booked as
@@ -1179,7 +1158,7 @@ Partial Module MondrianMod1
                         RNP(1) = RNP(1) + BurnHytempNtoRoot
                         LitNminGCPDay = LitNminGCPDay + (BurnHytempNtoRoot / GridArea)  'g m-2 day-1
                         EcosCinout = EcosCinout - BurnCLoss
-                        EcosNinout = EcosNinout - BurnHytempCtoRoot
+                        EcosNinout = EcosNinout - BurnHytempNVol
 
                     Next
                 End If
@@ -1192,7 +1171,6 @@ Partial Module MondrianMod1
             ispp = ispp + 1
         Loop
 
-99:     Return
     End Sub
 
 #End Region

@@ -711,7 +711,7 @@ Partial Module MondrianMod1
                     End If
                     ' Plant dies aboveground once the consecutive submerged days reach
                     ' FloodMortDays.
-                    If Not (Pdsubmerged(isp, iind) < FloodMortDays(isp)) Then
+                    If Pdsubmerged(isp, iind) >= FloodMortDays(isp) Then
                         AGMortality(isp, iind)
                         LFASpp(isp, 8) += 1
                     End If
@@ -729,7 +729,7 @@ Partial Module MondrianMod1
         End If
 
         'after two years of deep flooding all plants die
-        If Not (LTfloodtally < 730) Then
+        If LTfloodtally >= 730 Then
             Dim isp As Integer
             For isp = 1 To 5
                 For iind As Integer = 1 To iindmax(isp)

@@ -7,7 +7,7 @@ Imports System.Math
 ''' which headers and rows are written, so the same call is made every day and most days print
 ''' nothing.
 ''' </summary>
-Module MondrianMod1
+Partial Module MondrianMod1
 
     '*************************************************************************************************
     Private Sub Printout(ByVal iinsubset As Short, ByVal irun As Short, _
@@ -327,23 +327,23 @@ Module MondrianMod1
             Next k
 
             'Calculate N retention factors
-            Dim NUptFactorNHO3 As Single
+            Dim NRetAll As Single
             ' Retention of land-derived N is 1 minus all N losses over land influx. For example,
             ' losses of 2 against a land influx of 8 give 0.75. Losses larger than the influx give
             ' negative values.
-            Dim NUptFactorNH4 As Single = (1.0! - _
+            Dim NRetLand As Single = (1.0! - _
                 (((NH4NhydexpYr + NO3NhydexpYr + NdetexpYr + N2DntrYr + N2ODntrYr) / _
                                                         NinfluxLandYr)))
             ' Single division by a zero land influx gives -Infinity when losses are positive, and
             ' this floor turns that into -999. The floor also keeps the field at "-999.00," so it
             ' fits its 10-column slot. Zero losses over zero influx give NaN, which fails the
             ' comparison and is printed as is.
-            If NUptFactorNH4 < -999.0! Then
-                NUptFactorNH4 = -999.0!
+            If NRetLand < -999.0! Then
+                NRetLand = -999.0!
             End If
             ' Same losses, but divided by all NH4-N and NO3-N influx including precipitation. For
             ' example, losses of 2 over 10 give 0.80. No floor is applied to this value.
-            NUptFactorNHO3 = (1.0! - _
+            NRetAll = (1.0! - _
                 (((NH4NhydexpYr + NO3NhydexpYr + NdetexpYr + N2DntrYr + N2ODntrYr) / _
                                                         (NH4NinfluxYr + NO3NinfluxYr))))
 
@@ -425,8 +425,8 @@ Module MondrianMod1
             Print(11, TAB(POINTER(64)), Format(NO3NUptakeYr, "0.00") & ",")
             Print(11, TAB(POINTER(65)), Format(NAGltrfallYr, "0.00") & ",")
             Print(11, TAB(POINTER(66)), Format(NBGltrfallYr, "0.00") & ",")
-            Print(11, TAB(POINTER(67)), Format(NUptFactorNH4, "0.00") & ",")
-            Print(11, TAB(POINTER(68)), Format(NUptFactorNHO3, "0.00") & ",")
+            Print(11, TAB(POINTER(67)), Format(NRetLand, "0.00") & ",")
+            Print(11, TAB(POINTER(68)), Format(NRetAll, "0.00") & ",")
             Print(11, TAB(POINTER(69)), Format(CNPPYr, "0.0") & ",")
             Print(11, TAB(POINTER(70)), Format(CNEPYr, "0.0") & ",")
             Print(11, TAB(POINTER(71)), Format(CNEEYr, "0.0") & ",")

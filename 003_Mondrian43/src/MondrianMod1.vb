@@ -530,8 +530,7 @@ Partial Module MondrianMod1
             v2 = 2 * Rnd() - 1
             rsq = v1 ^ 2 + v2 ^ 2
         Loop
-        Dim gauss As Single = v1 * Math.Sqrt(-2 * Math.Log(rsq) / rsq)
-        Return gauss
+        Return v1 * Math.Sqrt(-2 * Math.Log(rsq) / rsq)
     End Function
 
     Private Sub DayEndCalcs()
