@@ -1,5 +1,4 @@
 Option Explicit On
-Imports VB = Microsoft.VisualBasic
 
 Module MondrianMod1
     '*** MondrianMod1
@@ -548,7 +547,7 @@ Module MondrianMod1
             MsgBox("Mondrian tried to create more than " & maxgenets & " genets in species " & isp & ". The genets were not created and an error was logged.")
             ErrCount = ErrCount + 1
             ErrLast = 18
-            GoTo FinishSub
+            Exit Sub
         End If
 
         For iind = 1 To inumb
@@ -617,7 +616,6 @@ Module MondrianMod1
 
         Next iind
 
-FinishSub:
     End Sub
 
     '*** Standard normal random deviate (polar method).
@@ -1530,7 +1528,7 @@ FinishSub:
 
         NH4NinfluxYr = NH4NinfluxYr + NinputtoECOS / GridArea
         NO3NinfluxYr = NO3NinfluxYr + NinputtoECOSyr / GridArea
-        ' NinfluxLandYr counts only the land inputs. Printout's kleach uses it; knew uses all
+        ' NinfluxLandYr counts only the land inputs. Printout's NRetLand uses it; NRetAll uses all
         ' influx.
         NinfluxLandYr = NinfluxLandYr + (Ninputnow + Ninputyrfromland) / GridArea  'to get total from landscape influx
 
@@ -2424,7 +2422,7 @@ FinishSub:
         Dim BioCutLitSDC As Single
         Dim BioCutLitAGN As Single
         Dim BioCutLitSDN As Single
-        Dim PFINLYear As Single
+        Dim BurnStemHgt As Single
         Dim Htreduc As Single
         Dim LivingBioHold As Single
         Dim CReduc As Single
@@ -2570,12 +2568,12 @@ FinishSub:
                 If BurnTr = True Then
                     For iind = 1 To iindmax(ispp)
                         '***First modify values of single ramet in parallel to BioCut process.  
-                        PFINLYear = Phgt(ispp, iind)
+                        BurnStemHgt = Phgt(ispp, iind)
                         LivingBioHold = PIP(ispp, iind, 1)
                         NSs = PIP(ispp, iind, 2)
                         If LivingBioHold > 0 Then
-                            If PFINLYear > BurnTrHeight Then
-                                Htreduc = (PFINLYear - BurnTrHeight) / PFINLYear
+                            If BurnStemHgt > BurnTrHeight Then
+                                Htreduc = (BurnStemHgt - BurnTrHeight) / BurnStemHgt
                             Else : Htreduc = 0  'No transfer, plant below burn height
                             End If
                             If Htreduc > 1 Then
@@ -2622,8 +2620,8 @@ FinishSub:
                             CAGltrfallDay += CSL / GridArea
                             NAGltrfallDay += NGeneLoss / GridArea
                         Else : If PIP(ispp, iind, 6) > 0 Then  'standing dead only
-                                If PFINLYear > BurnTrHeight Then
-                                    Htreduc = (PFINLYear - BurnTrHeight) / PFINLYear
+                                If BurnStemHgt > BurnTrHeight Then
+                                    Htreduc = (BurnStemHgt - BurnTrHeight) / BurnStemHgt
                                 Else
                                     Htreduc = 0
                                 End If
@@ -2954,7 +2952,7 @@ FinishSub:
         Dim TsrfAir As Single
         Dim Tsub As Single
         Dim Tdeep As Single
-        Dim TsubpresseM As Single
+        Dim TMSOM As Single
         ' Each FracAir value is the share of a layer below today's water level; that share takes
         ' water temperature and the rest takes air temperature. Example: litter from 0.2 to 0.3
         ' with water at 0.25 gives 0.5, so the surface temperature is halfway between air and
@@ -2986,7 +2984,7 @@ FinishSub:
         TsrfAir = (1 - FracAirAGL) * TdayAir + (FracAirAGL * TdayWater)
         Tsub = (1 - FracAirBGL) * TdayAir + (FracAirBGL * TdayWater)
         Tdeep = (1 - FracAirMUCK) * TdayAir + (FracAirMUCK * TdayWater)
-        TsubpresseM = (1 - FracAirMSOM) * TdayAir + (FracAirMSOM * TdayWater)
+        TMSOM = (1 - FracAirMSOM) * TdayAir + (FracAirMSOM * TdayWater)
 
         'add litter shading effect on soil temperature during the growing season. mfmod10p14:
         If TeffLitOM = True Then
@@ -2994,7 +2992,7 @@ FinishSub:
                 ' Litter shading lowers the deep and MSOM temperatures by TeffLitOMparm per unit
                 ' of surface litter C per unit area. This applies only in the growing season.
                 Tdeep = Tdeep - TeffLitOMparm * (GCP(ix, iy, 1) / (s ^ 2))
-                TsubpresseM = TsubpresseM - TeffLitOMparm * (GCP(ix, iy, 1) / (s ^ 2))
+                TMSOM = TMSOM - TeffLitOMparm * (GCP(ix, iy, 1) / (s ^ 2))
             End If
         End If
 
@@ -3010,7 +3008,7 @@ FinishSub:
             ' With TeffOM off, MUCK and MSOM decay run at their base rate whatever the
             ' temperature.
             udeep = Math.Exp(0.06931 * (Tdeep - 20))
-            usub = Math.Exp(0.06931 * (TsubpresseM - 20))
+            usub = Math.Exp(0.06931 * (TMSOM - 20))
         Else
             udeep = 1
             usub = 1
@@ -3519,12 +3517,12 @@ FinishSub:
 
         Dim CPexpcons As Single
         Dim NPexpcons As Single
-        Dim iexpCPconsT As Single
-        Dim iexpNPconsT As Single
+        Dim TotalCExp As Single
+        Dim TotalNExp As Single
 
         '*** Initialize export sums to 0 in order to sum over the cell grid
-        iexpCPconsT = 0
-        iexpNPconsT = 0
+        TotalCExp = 0
+        TotalNExp = 0
 
         For ix = 1 To GridixMax
             For iy = 1 To GridiyMax
@@ -3535,16 +3533,16 @@ FinishSub:
                 GCP(ix, iy, 1) = GCP(ix, iy, 1) - CPexpcons
                 GCP(ix, iy, 2) = GCP(ix, iy, 2) - NPexpcons
 
-                iexpCPconsT = iexpCPconsT + CPexpcons  'Must be positive
-                iexpNPconsT = iexpNPconsT + NPexpcons
+                TotalCExp = TotalCExp + CPexpcons  'Must be positive
+                TotalNExp = TotalNExp + NPexpcons
             Next iy
         Next ix
-        CdetExpYr = CdetExpYr + iexpCPconsT / GridArea
-        NdetexpYr = NdetexpYr + iexpNPconsT / GridArea
+        CdetExpYr = CdetExpYr + TotalCExp / GridArea
+        NdetexpYr = NdetexpYr + TotalNExp / GridArea
 
         'checking mass balance of C & N for whole simulation
-        EcosCinout = EcosCinout - iexpCPconsT
-        EcosNinout = EcosNinout - iexpNPconsT
+        EcosCinout = EcosCinout - TotalCExp
+        EcosNinout = EcosNinout - TotalNExp
 
     End Sub
 
@@ -3554,9 +3552,9 @@ FinishSub:
     Private Sub Printout(ByVal iinsubset As Short, ByVal irun As Short, ByVal iyr As Short, ByVal iday As Short)
         '*** mfmod10p14: rewrite to streamline and message corrections and improvements.
 
-        Dim barg(99) As Short
-        Dim ytms1(5) As Single
-        Dim ytms2(5) As Single
+        Dim ColPrint(99) As Short
+        Dim AvgPropBGC(5) As Single
+        Dim RGRLgtModAvg(5) As Single
 
         Dim i As Short
 
@@ -3598,12 +3596,12 @@ FinishSub:
             End If
         End If
 
-        ' TAB column stops: 1, 3, 7, then every 8, e.g. barg(4) = 15 and barg(10) = 63.
-        barg(1) = 1
-        barg(2) = 3
-        barg(3) = 7
+        ' TAB column stops: 1, 3, 7, then every 8, e.g. ColPrint(4) = 15 and ColPrint(10) = 63.
+        ColPrint(1) = 1
+        ColPrint(2) = 3
+        ColPrint(3) = 7
         For i = 4 To 99
-            barg(i) = 7 + (8 * (i - 3))  'to avoid overlap numbers along column gaps.
+            ColPrint(i) = 7 + (8 * (i - 3))  'to avoid overlap numbers along column gaps.
         Next
 
         '*** Then print out of LRS run input variable names, values:
@@ -3628,129 +3626,129 @@ FinishSub:
         If iday = 365 Then
             For ispp = 1 To 5
                 If PropBGCNneedAnnNum(ispp) > 0 Then
-                    ytms1(ispp) = PropBGCNneedAnnTot(ispp) / PropBGCNneedAnnNum(ispp)
+                    AvgPropBGC(ispp) = PropBGCNneedAnnTot(ispp) / PropBGCNneedAnnNum(ispp)
                 Else
-                    ytms1(ispp) = 0
+                    AvgPropBGC(ispp) = 0
                 End If
                 'Calc annual mean LgtMod & RGR. mfmod10p14 new function
                 If RGRLgtModNum(ispp) > 0 Then
-                    ytms2(ispp) = RGRLgtModSum(ispp) / RGRLgtModNum(ispp)
+                    RGRLgtModAvg(ispp) = RGRLgtModSum(ispp) / RGRLgtModNum(ispp)
                 Else
-                    ytms2(ispp) = 0
+                    RGRLgtModAvg(ispp) = 0
                 End If
             Next ispp
 
-            Dim kleach As Single  'N retention relative to landscape influx
-            Dim knew As Single  'N retention relative to total influx, ok even if < 0
+            Dim NRetLand As Single  'N retention relative to landscape influx
+            Dim NRetAll As Single  'N retention relative to total influx, ok even if < 0
             ' Retention against land influx. Example: exports 2 and land influx 8 give 0.75.
             ' Single division by zero does not throw, and the -999 floor also catches -Infinity.
-            kleach = 1 - ((NH4NhydexpYr + NO3NhydexpYr + NdetexpYr + NDntrYr) / NinfluxLandYr)
-            If kleach < -999 Then kleach = -999  'Make kleach readable
-            knew = 1 - ((NH4NhydexpYr + NO3NhydexpYr + NdetexpYr + NDntrYr) / (NH4NinfluxYr + NO3NinfluxYr))
+            NRetLand = 1 - ((NH4NhydexpYr + NO3NhydexpYr + NdetexpYr + NDntrYr) / NinfluxLandYr)
+            If NRetLand < -999 Then NRetLand = -999  'Make NRetLand readable
+            NRetAll = 1 - ((NH4NhydexpYr + NO3NhydexpYr + NdetexpYr + NDntrYr) / (NH4NinfluxYr + NO3NinfluxYr))
 
             '*** run, year numbers
-            Print(11, TAB(barg(1)), Format(irun, "0"))
-            Print(11, TAB(barg(2)), Format(iyr, "0"))
+            Print(11, TAB(ColPrint(1)), Format(irun, "0"))
+            Print(11, TAB(ColPrint(2)), Format(iyr, "0"))
             '*** density spp i
-            Print(11, TAB(barg(3)), Format(SppRams(1) / GridArea, "0.0"))
-            Print(11, TAB(barg(4)), Format(SppRams(2) / GridArea, "0.0"))
-            Print(11, TAB(barg(5)), Format(SppRams(3) / GridArea, "0.0"))
-            Print(11, TAB(barg(6)), Format(SppRams(4) / GridArea, "0.0"))
-            Print(11, TAB(barg(7)), Format(SppRams(5) / GridArea, "0.0"))
+            Print(11, TAB(ColPrint(3)), Format(SppRams(1) / GridArea, "0.0"))
+            Print(11, TAB(ColPrint(4)), Format(SppRams(2) / GridArea, "0.0"))
+            Print(11, TAB(ColPrint(5)), Format(SppRams(3) / GridArea, "0.0"))
+            Print(11, TAB(ColPrint(6)), Format(SppRams(4) / GridArea, "0.0"))
+            Print(11, TAB(ColPrint(7)), Format(SppRams(5) / GridArea, "0.0"))
             '*** ABNPP spp 1-5
-            Print(11, TAB(barg(8)), Format(CNPPYrSpp(1), "0.0"))
-            Print(11, TAB(barg(9)), Format(CNPPYrSpp(2), "0.0"))
-            Print(11, TAB(barg(10)), Format(CNPPYrSpp(3), "0.0"))
-            Print(11, TAB(barg(11)), Format(CNPPYrSpp(4), "0.0"))
-            Print(11, TAB(barg(12)), Format(CNPPYrSpp(5), "0.0"))
+            Print(11, TAB(ColPrint(8)), Format(CNPPYrSpp(1), "0.0"))
+            Print(11, TAB(ColPrint(9)), Format(CNPPYrSpp(2), "0.0"))
+            Print(11, TAB(ColPrint(10)), Format(CNPPYrSpp(3), "0.0"))
+            Print(11, TAB(ColPrint(11)), Format(CNPPYrSpp(4), "0.0"))
+            Print(11, TAB(ColPrint(12)), Format(CNPPYrSpp(5), "0.0"))
             '*** ANPP spp 1-5
-            Print(11, TAB(barg(13)), Format(CANPPYrSpp(1), "0.0"))
-            Print(11, TAB(barg(14)), Format(CANPPYrSpp(2), "0.0"))
-            Print(11, TAB(barg(15)), Format(CANPPYrSpp(3), "0.0"))
-            Print(11, TAB(barg(16)), Format(CANPPYrSpp(4), "0.0"))
-            Print(11, TAB(barg(17)), Format(CANPPYrSpp(5), "0.0"))
+            Print(11, TAB(ColPrint(13)), Format(CANPPYrSpp(1), "0.0"))
+            Print(11, TAB(ColPrint(14)), Format(CANPPYrSpp(2), "0.0"))
+            Print(11, TAB(ColPrint(15)), Format(CANPPYrSpp(3), "0.0"))
+            Print(11, TAB(ColPrint(16)), Format(CANPPYrSpp(4), "0.0"))
+            Print(11, TAB(ColPrint(17)), Format(CANPPYrSpp(5), "0.0"))
             '*** PBGCNN, RGRLM spp 1-5
-            Print(11, TAB(barg(18)), Format(ytms1(1), "0.00"))
-            Print(11, TAB(barg(19)), Format(ytms2(1), "0.00"))
-            Print(11, TAB(barg(20)), Format(ytms1(2), "0.00"))
-            Print(11, TAB(barg(21)), Format(ytms2(2), "0.00"))
-            Print(11, TAB(barg(22)), Format(ytms1(3), "0.00"))
-            Print(11, TAB(barg(23)), Format(ytms2(3), "0.00"))
-            Print(11, TAB(barg(24)), Format(ytms1(4), "0.00"))
-            Print(11, TAB(barg(25)), Format(ytms2(4), "0.00"))
-            Print(11, TAB(barg(26)), Format(ytms1(5), "0.00"))
-            Print(11, TAB(barg(27)), Format(ytms2(5), "0.00"))
+            Print(11, TAB(ColPrint(18)), Format(AvgPropBGC(1), "0.00"))
+            Print(11, TAB(ColPrint(19)), Format(RGRLgtModAvg(1), "0.00"))
+            Print(11, TAB(ColPrint(20)), Format(AvgPropBGC(2), "0.00"))
+            Print(11, TAB(ColPrint(21)), Format(RGRLgtModAvg(2), "0.00"))
+            Print(11, TAB(ColPrint(22)), Format(AvgPropBGC(3), "0.00"))
+            Print(11, TAB(ColPrint(23)), Format(RGRLgtModAvg(3), "0.00"))
+            Print(11, TAB(ColPrint(24)), Format(AvgPropBGC(4), "0.00"))
+            Print(11, TAB(ColPrint(25)), Format(RGRLgtModAvg(4), "0.00"))
+            Print(11, TAB(ColPrint(26)), Format(AvgPropBGC(5), "0.00"))
+            Print(11, TAB(ColPrint(27)), Format(RGRLgtModAvg(5), "0.00"))
             '*** AG litter C & N, thickness
-            Print(11, TAB(barg(28)), Format(GCPAGlitCsum / GridArea, "0.0"))
-            Print(11, TAB(barg(29)), Format(GCPAGlitNsum / GridArea, "0.0"))
+            Print(11, TAB(ColPrint(28)), Format(GCPAGlitCsum / GridArea, "0.0"))
+            Print(11, TAB(ColPrint(29)), Format(GCPAGlitNsum / GridArea, "0.0"))
             ' Thickness columns show the most recently computed cell, not a grid mean.
-            Print(11, TAB(barg(30)), Format(AGLvertdim(1) - AGLvertdim(2), "0.000"))
+            Print(11, TAB(ColPrint(30)), Format(AGLvertdim(1) - AGLvertdim(2), "0.000"))
             '*** BG litter C & N, thickness
-            Print(11, TAB(barg(31)), Format(GCPBGlitCsum / GridArea, "0.0"))
-            Print(11, TAB(barg(32)), Format(GCPBGlitNsum / GridArea, "0.0"))
-            Print(11, TAB(barg(33)), Format(BGLvertdim(1) - BGLvertdim(2), "0.000"))
+            Print(11, TAB(ColPrint(31)), Format(GCPBGlitCsum / GridArea, "0.0"))
+            Print(11, TAB(ColPrint(32)), Format(GCPBGlitNsum / GridArea, "0.0"))
+            Print(11, TAB(ColPrint(33)), Format(BGLvertdim(1) - BGLvertdim(2), "0.000"))
             '*** MUCK C & N, thickness
-            Print(11, TAB(barg(34)), Format(GCPMUCKCsum / GridArea, "0.0"))
-            Print(11, TAB(barg(35)), Format(GCPMUCKNsum / GridArea, "0.0"))
-            Print(11, TAB(barg(36)), Format(MUCKvertdim(1) - MUCKvertdim(2), "0.000"))
+            Print(11, TAB(ColPrint(34)), Format(GCPMUCKCsum / GridArea, "0.0"))
+            Print(11, TAB(ColPrint(35)), Format(GCPMUCKNsum / GridArea, "0.0"))
+            Print(11, TAB(ColPrint(36)), Format(MUCKvertdim(1) - MUCKvertdim(2), "0.000"))
             '*** MSOM C & N
-            Print(11, TAB(barg(37)), Format(GCPMSOMCsum / GridArea, "0.0"))
-            Print(11, TAB(barg(38)), Format(GCPMSOMNsum / GridArea, "0.0"))
+            Print(11, TAB(ColPrint(37)), Format(GCPMSOMCsum / GridArea, "0.0"))
+            Print(11, TAB(ColPrint(38)), Format(GCPMSOMNsum / GridArea, "0.0"))
             ' inorganic N & C total
-            Print(11, TAB(barg(39)), Format(GCPINsum / GridArea, "0.0"))
-            Print(11, TAB(barg(40)), Format((RNP(1) + RNP(2)) / GridArea, "0.0"))
-            Print(11, TAB(barg(41)), Format(EcosystemC / GridArea, "0.0"))
+            Print(11, TAB(ColPrint(39)), Format(GCPINsum / GridArea, "0.0"))
+            Print(11, TAB(ColPrint(40)), Format((RNP(1) + RNP(2)) / GridArea, "0.0"))
+            Print(11, TAB(ColPrint(41)), Format(EcosystemC / GridArea, "0.0"))
             '*** NH4 & NO3 influx, hydexp
-            Print(11, TAB(barg(42)), Format(NH4NinfluxYr, "0.00"))
-            Print(11, TAB(barg(43)), Format(NO3NinfluxYr, "0.00"))
+            Print(11, TAB(ColPrint(42)), Format(NH4NinfluxYr, "0.00"))
+            Print(11, TAB(ColPrint(43)), Format(NO3NinfluxYr, "0.00"))
             '***  hyd
-            Print(11, TAB(barg(44)), Format(NH4NhydexpYr, "0.00"))
-            Print(11, TAB(barg(45)), Format(NO3NhydexpYr, "0.00"))
-            Print(11, TAB(barg(46)), Format(NdetexpYr, "0.00"))
+            Print(11, TAB(ColPrint(44)), Format(NH4NhydexpYr, "0.00"))
+            Print(11, TAB(ColPrint(45)), Format(NO3NhydexpYr, "0.00"))
+            Print(11, TAB(ColPrint(46)), Format(NdetexpYr, "0.00"))
             '*** Min lit, MUCK, MSOM
-            Print(11, TAB(barg(47)), Format(LitNminYr, "0.00"))
-            Print(11, TAB(barg(48)), Format(MUCKNminYr, "0.00"))
-            Print(11, TAB(barg(49)), Format(MSOMNminYr, "0.00"))
+            Print(11, TAB(ColPrint(47)), Format(LitNminYr, "0.00"))
+            Print(11, TAB(ColPrint(48)), Format(MUCKNminYr, "0.00"))
+            Print(11, TAB(ColPrint(49)), Format(MSOMNminYr, "0.00"))
             '*** Nitrif denitr tran
-            Print(11, TAB(barg(50)), Format(NitrifYr, "0.00"))
-            Print(11, TAB(barg(51)), Format(NDntrYr, "0.00"))
-            Print(11, TAB(barg(52)), Format(NtransYr, "0.00"))
+            Print(11, TAB(ColPrint(50)), Format(NitrifYr, "0.00"))
+            Print(11, TAB(ColPrint(51)), Format(NDntrYr, "0.00"))
+            Print(11, TAB(ColPrint(52)), Format(NtransYr, "0.00"))
             '*** NH4 NO3 uptake
-            Print(11, TAB(barg(53)), Format(NH4NUptakeYr, "0.00"))
-            Print(11, TAB(barg(54)), Format(NO3NUptakeYr, "0.00"))
+            Print(11, TAB(ColPrint(53)), Format(NH4NUptakeYr, "0.00"))
+            Print(11, TAB(ColPrint(54)), Format(NO3NUptakeYr, "0.00"))
             '*** AGlitfa, BGlitfa
-            Print(11, TAB(barg(55)), Format(NAGltrfallYr, "0.00"))
-            Print(11, TAB(barg(56)), Format(NBGltrfallYr, "0.00"))
+            Print(11, TAB(ColPrint(55)), Format(NAGltrfallYr, "0.00"))
+            Print(11, TAB(ColPrint(56)), Format(NBGltrfallYr, "0.00"))
             '*** N retention
-            Print(11, TAB(barg(57)), Format(kleach, "0.00"))
-            Print(11, TAB(barg(58)), Format(knew, "0.00"))
+            Print(11, TAB(ColPrint(57)), Format(NRetLand, "0.00"))
+            Print(11, TAB(ColPrint(58)), Format(NRetAll, "0.00"))
             '*** C tots
-            Print(11, TAB(barg(59)), Format(CNPPYr, "0.0"))
-            Print(11, TAB(barg(60)), Format(CNEPYr, "0.0"))
-            Print(11, TAB(barg(61)), Format(CHetRespYr, "0.0"))
-            Print(11, TAB(barg(62)), Format(CAGgrowthYr, "0.0"))
-            Print(11, TAB(barg(63)), Format(CBGallocYr, "0.0"))
-            Print(11, TAB(barg(64)), Format(CAGltrfallYr, "0.0"))
-            Print(11, TAB(barg(65)), Format(CBGltrfallYr, "0.0"))
-            Print(11, TAB(barg(66)), Format(CdetExpYr, "0.0"))
-            Print(11, TAB(barg(67)), Format(CtoMSOMYr, "0.0"))
-            Print(11, TAB(barg(68)), Format(CtoMUCKYr, "0.0"))
+            Print(11, TAB(ColPrint(59)), Format(CNPPYr, "0.0"))
+            Print(11, TAB(ColPrint(60)), Format(CNEPYr, "0.0"))
+            Print(11, TAB(ColPrint(61)), Format(CHetRespYr, "0.0"))
+            Print(11, TAB(ColPrint(62)), Format(CAGgrowthYr, "0.0"))
+            Print(11, TAB(ColPrint(63)), Format(CBGallocYr, "0.0"))
+            Print(11, TAB(ColPrint(64)), Format(CAGltrfallYr, "0.0"))
+            Print(11, TAB(ColPrint(65)), Format(CBGltrfallYr, "0.0"))
+            Print(11, TAB(ColPrint(66)), Format(CdetExpYr, "0.0"))
+            Print(11, TAB(ColPrint(67)), Format(CtoMSOMYr, "0.0"))
+            Print(11, TAB(ColPrint(68)), Format(CtoMUCKYr, "0.0"))
             '*** CBalance, NBalance, no. of errors
-            Print(11, TAB(barg(69)), Format(Cmassbal, "0"))
-            Print(11, TAB(barg(70)), Format(Nmassbal, "0.0"))
-            Print(11, TAB(barg(71)), Format(ErrCount, "0"))
-            Print(11, TAB(barg(72)), Format(ErrLast, "0"))
+            Print(11, TAB(ColPrint(69)), Format(Cmassbal, "0"))
+            Print(11, TAB(ColPrint(70)), Format(Nmassbal, "0.0"))
+            Print(11, TAB(ColPrint(71)), Format(ErrCount, "0"))
+            Print(11, TAB(ColPrint(72)), Format(ErrLast, "0"))
             '*** Printout species combination number choice from user
-            Print(11, TAB(barg(73)), Format(sppcomb, "0"))
+            Print(11, TAB(ColPrint(73)), Format(sppcomb, "0"))
             '*** Printout iinsubset number.
-            Print(11, TAB(barg(74)), Format(iinsubset, "0"))
+            Print(11, TAB(ColPrint(74)), Format(iinsubset, "0"))
             '*** Print out the changed parameter values of this insubset.
             For i = 1 To 15
                 ' Large run sets print the changed values for this subset. Otherwise the array is
                 ' all zero.
-                Print(11, TAB(barg(74 + i)), LRParaChangeVals(iinsubset, i) & " ")
+                Print(11, TAB(ColPrint(74 + i)), LRParaChangeVals(iinsubset, i) & " ")
             Next i
-            PrintLine(11, TAB(barg(91)), "")
+            PrintLine(11, TAB(ColPrint(91)), "")
         End If
 
         '** Species 1 tallies.
@@ -3762,18 +3760,18 @@ FinishSub:
                 PrintLine(13, "  === ======= ======= ======= ======= ======= ======= ======= ======= ======= =======")
             End If
             If iday = 365 Then
-                Print(13, TAB(barg(1)), Format(irun, "0"))
-                Print(13, TAB(barg(2)), Format(iyr, "0"))
-                Print(13, TAB(barg(3)), Format(SppRams(1), "0"))
-                Print(13, TAB(barg(4)), Format(SppCsum(1), "0.0"))
-                Print(13, TAB(barg(5)), Format(SppNsum(1), "0.0"))
-                Print(13, TAB(barg(6)), Format(CNPPYrSpp(1), "0.0"))
-                Print(13, TAB(barg(7)), Format(Sp1AGnumber, "0"))
-                Print(13, TAB(barg(8)), Format(Sp1AGCsum, "0.0"))
-                Print(13, TAB(barg(9)), Format(Sp1AGNsum, "0.0"))
-                Print(13, TAB(barg(10)), Format(Sp1BGnumber, "0"))
-                Print(13, TAB(barg(11)), Format(Sp1BGCsum, "0.0"))
-                PrintLine(13, TAB(barg(12)), Format(Sp1BGNsum, "0.0"))
+                Print(13, TAB(ColPrint(1)), Format(irun, "0"))
+                Print(13, TAB(ColPrint(2)), Format(iyr, "0"))
+                Print(13, TAB(ColPrint(3)), Format(SppRams(1), "0"))
+                Print(13, TAB(ColPrint(4)), Format(SppCsum(1), "0.0"))
+                Print(13, TAB(ColPrint(5)), Format(SppNsum(1), "0.0"))
+                Print(13, TAB(ColPrint(6)), Format(CNPPYrSpp(1), "0.0"))
+                Print(13, TAB(ColPrint(7)), Format(Sp1AGnumber, "0"))
+                Print(13, TAB(ColPrint(8)), Format(Sp1AGCsum, "0.0"))
+                Print(13, TAB(ColPrint(9)), Format(Sp1AGNsum, "0.0"))
+                Print(13, TAB(ColPrint(10)), Format(Sp1BGnumber, "0"))
+                Print(13, TAB(ColPrint(11)), Format(Sp1BGCsum, "0.0"))
+                PrintLine(13, TAB(ColPrint(12)), Format(Sp1BGNsum, "0.0"))
             End If
             'End of section to replace old sp1 array collection system with printout in print sub.  mfmod10p9.
 
@@ -3789,23 +3787,23 @@ FinishSub:
                 For ispp = 1 To 5
                     For iind = 1 To iindmax(ispp)
                         If PIP(ispp, iind, 3) > 0 Or pil(ispp, iind, 1) > 0 Or pil(ispp, iind, 2) > 0 Then
-                            Print(15, TAB(barg(1)), Format(irun, "0"))
-                            Print(15, TAB(barg(2)), Format(iyr, "0"))
-                            Print(15, TAB(barg(3)), Format(iday, "0"))
-                            Print(15, TAB(barg(4)), Format(ispp, "0"))
-                            Print(15, TAB(barg(5)), Format(iind, "0"))
-                            Print(15, TAB(barg(6)), Format(pgr(ispp, iind, 1), "0"))
-                            Print(15, TAB(barg(7)), Format(pgr(ispp, iind, 3), "0"))
-                            Print(15, TAB(barg(8)), Format(pgr(ispp, iind, 4), "0"))
-                            Print(15, TAB(barg(9)), Format(pil(ispp, iind, 1), "0.00"))
-                            Print(15, TAB(barg(10)), Format(pil(ispp, iind, 2), "0.00"))
-                            Print(15, TAB(barg(11)), Format(Int(pil(ispp, iind, 1) / s) + 1, "0"))
-                            Print(15, TAB(barg(12)), Format(Int(pil(ispp, iind, 2) / s) + 1, "0"))
+                            Print(15, TAB(ColPrint(1)), Format(irun, "0"))
+                            Print(15, TAB(ColPrint(2)), Format(iyr, "0"))
+                            Print(15, TAB(ColPrint(3)), Format(iday, "0"))
+                            Print(15, TAB(ColPrint(4)), Format(ispp, "0"))
+                            Print(15, TAB(ColPrint(5)), Format(iind, "0"))
+                            Print(15, TAB(ColPrint(6)), Format(pgr(ispp, iind, 1), "0"))
+                            Print(15, TAB(ColPrint(7)), Format(pgr(ispp, iind, 3), "0"))
+                            Print(15, TAB(ColPrint(8)), Format(pgr(ispp, iind, 4), "0"))
+                            Print(15, TAB(ColPrint(9)), Format(pil(ispp, iind, 1), "0.00"))
+                            Print(15, TAB(ColPrint(10)), Format(pil(ispp, iind, 2), "0.00"))
+                            Print(15, TAB(ColPrint(11)), Format(Int(pil(ispp, iind, 1) / s) + 1, "0"))
+                            Print(15, TAB(ColPrint(12)), Format(Int(pil(ispp, iind, 2) / s) + 1, "0"))
                             ' BG C here includes internode cost.
-                            Print(15, TAB(barg(13)), Format(PIP(ispp, iind, 3) + PIP(ispp, iind, 5), "0.000"))
-                            Print(15, TAB(barg(14)), Format(PIP(ispp, iind, 4), "0.0000"))
-                            Print(15, TAB(barg(15)), Format(PIP(ispp, iind, 1), "0.000"))
-                            PrintLine(15, TAB(barg(16)), Format(PIP(ispp, iind, 2), "0.0000"))
+                            Print(15, TAB(ColPrint(13)), Format(PIP(ispp, iind, 3) + PIP(ispp, iind, 5), "0.000"))
+                            Print(15, TAB(ColPrint(14)), Format(PIP(ispp, iind, 4), "0.0000"))
+                            Print(15, TAB(ColPrint(15)), Format(PIP(ispp, iind, 1), "0.000"))
+                            PrintLine(15, TAB(ColPrint(16)), Format(PIP(ispp, iind, 2), "0.0000"))
                         End If
                     Next iind
                 Next ispp
@@ -3861,34 +3859,34 @@ FinishSub:
 
             If iday = 365 Then
                 For ispp = 1 To 5
-                    Print(16, TAB(barg(1)), Format(irun, "0"))
-                    Print(16, TAB(barg(2)), Format(iyr, "0"))
-                    Print(16, TAB(barg(3)), Format(ispp, "0"))
+                    Print(16, TAB(ColPrint(1)), Format(irun, "0"))
+                    Print(16, TAB(ColPrint(2)), Format(iyr, "0"))
+                    Print(16, TAB(ColPrint(3)), Format(ispp, "0"))
                     ' Rates are per living ramet. A species with none still ends its row with an
                     ' empty PrintLine.
                     If SppRams(ispp) > 0 Then
-                        Print(16, TAB(barg(4)), Format(LFASpp(ispp, 1), "0"))
-                        Print(16, TAB(barg(5)), Format(LFASpp(ispp, 1) / SppRams(ispp), "0.0"))
-                        Print(16, TAB(barg(6)), Format(LFASpp(ispp, 2), "0"))
-                        Print(16, TAB(barg(7)), Format(LFASpp(ispp, 2) / SppRams(ispp), "0.0"))
-                        Print(16, TAB(barg(8)), Format(LFASpp(ispp, 3), "0"))
-                        Print(16, TAB(barg(9)), Format(LFASpp(ispp, 3) / SppRams(ispp), "0.0"))
-                        Print(16, TAB(barg(10)), Format(LFASpp(ispp, 4), "0"))
-                        Print(16, TAB(barg(11)), Format(LFASpp(ispp, 4) / SppRams(ispp), "0.0"))
-                        Print(16, TAB(barg(12)), Format(LFASpp(ispp, 5), "0"))
-                        Print(16, TAB(barg(13)), Format(LFASpp(ispp, 5) / SppRams(ispp), "0.0"))
-                        Print(16, TAB(barg(14)), Format(LFASpp(ispp, 6), "0"))
-                        Print(16, TAB(barg(15)), Format(LFASpp(ispp, 6) / SppRams(ispp), "0.00"))
-                        Print(16, TAB(barg(16)), Format(LFASpp(ispp, 7), "0"))
-                        Print(16, TAB(barg(17)), Format(LFASpp(ispp, 7) / SppRams(ispp), "0.00"))
-                        Print(16, TAB(barg(18)), Format(LFASpp(ispp, 8), "0"))
-                        Print(16, TAB(barg(19)), Format(LFASpp(ispp, 8) / SppRams(ispp), "0.00"))
-                        Print(16, TAB(barg(20)), Format(LFASpp(ispp, 9), "0"))
-                        Print(16, TAB(barg(21)), Format(LFASpp(ispp, 9) / SppRams(ispp), "0.00"))
-                        Print(16, TAB(barg(22)), Format(LFASpp(ispp, 10), "0"))
-                        Print(16, TAB(barg(23)), Format(LFASpp(ispp, 10) / SppRams(ispp), "0.00"))
-                        Print(16, TAB(barg(24)), Format(LFASpp(ispp, 11), "0"))
-                        PrintLine(16, TAB(barg(25)), Format(LFASpp(ispp, 11) / SppRams(ispp), "0.00"))
+                        Print(16, TAB(ColPrint(4)), Format(LFASpp(ispp, 1), "0"))
+                        Print(16, TAB(ColPrint(5)), Format(LFASpp(ispp, 1) / SppRams(ispp), "0.0"))
+                        Print(16, TAB(ColPrint(6)), Format(LFASpp(ispp, 2), "0"))
+                        Print(16, TAB(ColPrint(7)), Format(LFASpp(ispp, 2) / SppRams(ispp), "0.0"))
+                        Print(16, TAB(ColPrint(8)), Format(LFASpp(ispp, 3), "0"))
+                        Print(16, TAB(ColPrint(9)), Format(LFASpp(ispp, 3) / SppRams(ispp), "0.0"))
+                        Print(16, TAB(ColPrint(10)), Format(LFASpp(ispp, 4), "0"))
+                        Print(16, TAB(ColPrint(11)), Format(LFASpp(ispp, 4) / SppRams(ispp), "0.0"))
+                        Print(16, TAB(ColPrint(12)), Format(LFASpp(ispp, 5), "0"))
+                        Print(16, TAB(ColPrint(13)), Format(LFASpp(ispp, 5) / SppRams(ispp), "0.0"))
+                        Print(16, TAB(ColPrint(14)), Format(LFASpp(ispp, 6), "0"))
+                        Print(16, TAB(ColPrint(15)), Format(LFASpp(ispp, 6) / SppRams(ispp), "0.00"))
+                        Print(16, TAB(ColPrint(16)), Format(LFASpp(ispp, 7), "0"))
+                        Print(16, TAB(ColPrint(17)), Format(LFASpp(ispp, 7) / SppRams(ispp), "0.00"))
+                        Print(16, TAB(ColPrint(18)), Format(LFASpp(ispp, 8), "0"))
+                        Print(16, TAB(ColPrint(19)), Format(LFASpp(ispp, 8) / SppRams(ispp), "0.00"))
+                        Print(16, TAB(ColPrint(20)), Format(LFASpp(ispp, 9), "0"))
+                        Print(16, TAB(ColPrint(21)), Format(LFASpp(ispp, 9) / SppRams(ispp), "0.00"))
+                        Print(16, TAB(ColPrint(22)), Format(LFASpp(ispp, 10), "0"))
+                        Print(16, TAB(ColPrint(23)), Format(LFASpp(ispp, 10) / SppRams(ispp), "0.00"))
+                        Print(16, TAB(ColPrint(24)), Format(LFASpp(ispp, 11), "0"))
+                        PrintLine(16, TAB(ColPrint(25)), Format(LFASpp(ispp, 11) / SppRams(ispp), "0.00"))
                     Else
                         PrintLine(16, "")
                     End If

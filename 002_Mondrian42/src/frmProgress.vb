@@ -23,30 +23,21 @@ Public Class frmProgress
         'Rectangle
         Dim rpi As Rectangle 'Individual rectangles for patches, species 1:5
         Dim r As Rectangle  'Temporary helper square for legend
-        Dim r1 As New Rectangle(5, 50, 600, 600) 'define rectangle for Legend
         Dim rp As Rectangle 'Rectangle for GCP grid cells
 
         ' Legend Pens and brushes:
         Dim penGrid As New Pen(Color.Gray) 'Legend: Grid
-        Dim penBlack As New Pen(System.Drawing.Color.Black)
-        Dim myBrush As New SolidBrush(System.Drawing.Color.Black) 'Legend: Black Brush
-        Dim bgcolor As Color = Color.FromArgb(224, 224, 224) 'Legend: background colour
 
         'Colours for different species/patch types:
         'Species 1:
-        Dim pens1 As New Pen(System.Drawing.Color.LimeGreen)
         Dim brushs1 As New SolidBrush(System.Drawing.Color.LimeGreen)
         'Species 2:
-        Dim pens2 As New Pen(System.Drawing.Color.Green)
         Dim brushs2 As New SolidBrush(System.Drawing.Color.Green)
         'Species 3:
-        Dim pens3 As New Pen(System.Drawing.Color.DarkGreen)
         Dim brushs3 As New SolidBrush(System.Drawing.Color.DarkGreen)
         'Species 4:
-        Dim pens4 As New Pen(System.Drawing.Color.LawnGreen)
         Dim brushs4 As New SolidBrush(System.Drawing.Color.LawnGreen)
         'Species 5:
-        Dim pens5 As New Pen(System.Drawing.Color.LightGreen)
         Dim brushs5 As New SolidBrush(System.Drawing.Color.LightGreen)
 
         'GCP rectangles for successive 50 {g C} / m2 intervals:
@@ -134,22 +125,22 @@ Public Class frmProgress
         Next
 
         'Positions of the individuals:
-        Dim pPation As Decimal 'PresentXLocation
-        Dim pPatioY As Decimal 'PresentYLocation
+        Dim PresentX As Decimal 'PresentXLocation
+        Dim PresentY As Decimal 'PresentYLocation
         Dim sx As Integer ' for patches
         Dim sy As Integer ' for patches
 
         'Display individuals of species 1-5
         For i = 1 To 5
             For j = 1 To iindmax(i) 'read values of kp from kp array
-                pPation = pil(i, j, 1) 'Get x coordinate from pil for species i, individual j
-                pPatioY = pil(i, j, 2) 'Get y coordinate from pil for species i, individual j
+                PresentX = pil(i, j, 1) 'Get x coordinate from pil for species i, individual j
+                PresentY = pil(i, j, 2) 'Get y coordinate from pil for species i, individual j
                 ' An individual with a zero or negative coordinate is not drawn.
-                If pPation > 0 And pPatioY > 0 Then
+                If PresentX > 0 And PresentY > 0 Then
                     ' Maps a model position over the extent s * GridixMax onto 600 pixels. For
                     ' example, s = 10, GridixMax = 40 and x = 200 give 10 + 200 / 400 * 600 = 310.
-                    sx = 10 + CInt(CSng(pPation) / (s * GridixMax) * 600) 'For all patches
-                    sy = 60 + CInt(CSng(pPatioY) / (s * GridiyMax) * 600) 'For all patches
+                    sx = 10 + CInt(PresentX / (s * GridixMax) * 600) 'For all patches
+                    sy = 60 + CInt(PresentY / (s * GridiyMax) * 600) 'For all patches
 
                     ' Both sizes keep the symbol centred on (sx, sy). Species 5 is drawn larger so
                     ' it stays visible.
@@ -217,7 +208,7 @@ Public Class frmProgress
         'Legend: GCP successive 50 {g C} / m2 intervals:
         g.FillRectangle(SolidBrush5, r)
 
-        For Each d As IDisposable In New IDisposable() {penGrid, penBlack, myBrush, pens1, brushs1, pens2, brushs2, pens3, brushs3, pens4, brushs4, pens5, brushs5, SolidBrush0, SolidBrush1, SolidBrush2, SolidBrush3, SolidBrush4, SolidBrush5}
+        For Each d As IDisposable In New IDisposable() {penGrid, brushs1, brushs2, brushs3, brushs4, brushs5, SolidBrush0, SolidBrush1, SolidBrush2, SolidBrush3, SolidBrush4, SolidBrush5}
             d.Dispose()
         Next
     End Sub
