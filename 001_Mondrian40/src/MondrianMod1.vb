@@ -505,7 +505,7 @@ Partial Module MondrianMod1
         Dim iindx As Short  ' individual ramet number
         Dim done As Boolean     ' T when a free place in the PIP is found
         Dim seedval As Long     ' Random number seed for the species
-        Dim zseed As Single     ' Normally distributed random value
+        Dim znorm As Single     ' Normally distributed random value
         Dim tempC As Single     ' new ramet C value, as a fraction of the maximum ramet C
         Dim tempAC As Single    ' initial ramet aboveground C [g C]
         Dim tempBC As Single    ' initial ramet belowground C [g C]
@@ -564,10 +564,10 @@ Partial Module MondrianMod1
 
                 ' Assign initial individual ramet mass values:
                 ' Assign a random ramet plant C value, shifted by about 25%.
-                zseed = NormDist()
+                znorm = NormDist()
                 ' The start size varies about initRamC with a standard deviation of 25% of it,
-                ' clamped to 0 to 1. For example, initRamC 0.5 and zseed 1 give 0.625.
-                tempC = (1.0 + (0.25 * zseed)) * initRamC(isp)
+                ' clamped to 0 to 1. For example, initRamC 0.5 and znorm 1 give 0.625.
+                tempC = (1.0 + (0.25 * znorm)) * initRamC(isp)
                 If tempC > 1 Then tempC = 1
                 If tempC < 0 Then tempC = 0
                 tempAC = tempC * maxPlantAGC(isp)
@@ -630,7 +630,7 @@ Partial Module MondrianMod1
         ' ypos) and the generator is reseeded from the system timer.
         Dim iindx As Short  ' individual ramet number
         Dim done As Boolean     ' T when a free place in the PIP is found
-        Dim zseed As Single     ' Normally distributed random value
+        Dim znorm As Single     ' Normally distributed random value
         Dim tempC As Single     ' new ramet C value, as a fraction of the maximum ramet C
         Dim tempAC As Single    ' initial ramet aboveground C [g C]
         Dim tempBC As Single    ' initial ramet belowground C [g C]
@@ -669,8 +669,8 @@ Partial Module MondrianMod1
                 pil(isp, iindx, 1) = s * ((xpos - 1) + Rnd())
                 pil(isp, iindx, 2) = s * ((ypos - 1) + Rnd())
 
-                zseed = NormDist()
-                tempC = (1.0 + (0.25 * zseed)) * initRamC(isp)
+                znorm = NormDist()
+                tempC = (1.0 + (0.25 * znorm)) * initRamC(isp)
                 If tempC > 1 Then tempC = 1
                 If tempC < 0 Then tempC = 0
                 tempAC = tempC * maxPlantAGC(isp)
@@ -710,21 +710,21 @@ Partial Module MondrianMod1
 
     ' ==== NormDist - Routine to generate a normally distributed random value ====
     Private Function NormDist() As Single
-        Dim X As Single    ' One random number, drawn from ( -1 < X < 1 )   [-]
-        Dim Y As Single    ' Another random number, drawn from ( -1 < Y < 1 ) [-]
-        Dim Z As Single    ' x2 + y2; must be < 1  [-]
+        Dim v1 As Single    ' One random number, drawn from ( -1 < v1 < 1 )   [-]
+        Dim v2 As Single    ' Another random number, drawn from ( -1 < v2 < 1 ) [-]
+        Dim rsq As Single    ' v1^2 + v2^2; must be < 1  [-]
 
         ' Polar method. A point is drawn in the square -1 to 1 until it lies inside the unit
-        ' circle, then X is scaled to a standard normal value with mean 0 and standard deviation
-        ' 1. About 21% of draws are rejected (1 - pi/4). The second normal value that Y could give
+        ' circle, then v1 is scaled to a standard normal value with mean 0 and standard deviation
+        ' 1. About 21% of draws are rejected (1 - pi/4). The second normal value that v2 could give
         ' is not used.
-        Z = 1
-        Do Until Z < 1
-            X = 2 * Rnd() - 1
-            Y = 2 * Rnd() - 1
-            Z = (X ^ 2) + (Y ^ 2)
+        rsq = 1
+        Do Until rsq < 1
+            v1 = 2 * Rnd() - 1
+            v2 = 2 * Rnd() - 1
+            rsq = (v1 ^ 2) + (v2 ^ 2)
         Loop
-        NormDist = X * Math.Sqrt(-2 * System.Math.Log(Z) / Z)
+        NormDist = v1 * Math.Sqrt(-2 * System.Math.Log(rsq) / rsq)
     End Function
 
     ' ==== DayEndCalcs - Final sums of things that were resummed often during each day ===
@@ -831,17 +831,17 @@ Partial Module MondrianMod1
         Dim jx As Short ' x-coordinate index of the dead individual
         Dim jy As Short ' y-coordinate index of the dead individual
 
-        Dim loosBGC As Single   ' Total BG live and reserve C mass being input back into the litter pool [gC]
-        Dim loosBGN As Single   ' Total BG live N mass being input back into the litter pool [gN]
+        Dim bgcdead As Single   ' Total BG live and reserve C mass being input back into the litter pool [gC]
+        Dim bgndead As Single   ' Total BG live N mass being input back into the litter pool [gN]
 
         ' Cell index from location: with s = 0.5 m, x = 1.2 m gives Int(2.4) + 1 = 3.
         jx = CShort(Int(pil(jspp, jind, 1) / s) + 1)   ' Finds the ix location in the grid cell map
         jy = CShort(Int(pil(jspp, jind, 2) / s) + 1)   ' Finds the iy location in the grid cell map
 
-        loosBGC = PIP(jspp, jind, 3) + PIP(jspp, jind, 5)
-        loosBGN = PIP(jspp, jind, 4)
-        GCP(jx, jy, 7) += loosBGC
-        GCP(jx, jy, 8) += loosBGN
+        bgcdead = PIP(jspp, jind, 3) + PIP(jspp, jind, 5)
+        bgndead = PIP(jspp, jind, 4)
+        GCP(jx, jy, 7) += bgcdead
+        GCP(jx, jy, 8) += bgndead
         PIP(jspp, jind, 3) = 0
         PIP(jspp, jind, 4) = 0
         PIP(jspp, jind, 5) = 0
@@ -871,8 +871,8 @@ Partial Module MondrianMod1
         pgr(jspp, jind, 5) = 0
 
         ' Litter fluxes are kept per m2 of the whole grid.
-        CBGLtrfallDay += loosBGC / GridArea
-        NBGLtrfallDay += loosBGN / GridArea
+        CBGLtrfallDay += bgcdead / GridArea
+        NBGLtrfallDay += bgndead / GridArea
     End Sub
 
     ''' <summary>
@@ -1001,22 +1001,22 @@ Partial Module MondrianMod1
         Dim iday As Short      ' Index number for each day of the year of input scenario data
         Dim nParaChangeBLs As Short   ' Number of batch runs
 
-        Dim ia(475) As Short       ' Array holding parameter index numbers
-        Dim ib(475) As String      ' Array holding parameter names
-        Dim rfg As String = ""   ' Parameter echo output filename
-        Dim rfh As String = ""   ' Batch echo output filename
+        Dim ParaIndex(475) As Short       ' Array holding parameter index numbers
+        Dim ParaNames(475) As String      ' Array holding parameter names
+        Dim ParaOutFile As String = ""   ' Parameter echo output filename
+        Dim BatchOutFile As String = ""   ' Batch echo output filename
 
-        Dim tempo As Boolean               ' True to write the echo output files
+        Dim EchoFlag As Boolean               ' True to write the echo output files
 
-        Dim ic(5) As Short 'Used to mark the species with a 1, whether they are in use
+        Dim SppInitPresent(5) As Short 'Used to mark the species with a 1, whether they are in use
 
         'Read data input files; names from the master interface form
         FileOpen(20, parafile, OpenMode.Input)    'current read input parameter file
 
-        tempo = True
+        EchoFlag = True
         ' Echo copies of the inputs go to the output folder.
-        If tempo = True Then rfg = outputfolder & "\MondrianParaOut.txt"
-        FileOpen(21, rfg, OpenMode.Output)    ' Output file from the input parameter file
+        If EchoFlag = True Then ParaOutFile = outputfolder & "\MondrianParaOut.txt"
+        FileOpen(21, ParaOutFile, OpenMode.Output)    ' Output file from the input parameter file
         FileOpen(22, seedfile, OpenMode.Input)                     ' open up input file for the random number seeds to use
 
         ' Each input file starts with two comment lines, which are kept in OutputComments for the
@@ -1024,14 +1024,14 @@ Partial Module MondrianMod1
         Input(20, OutputComments(6))
         Input(20, OutputComments(7))
         i = 1
-        ' Values go into ParaValue by row position, not by the index number read into ia, which is
+        ' Values go into ParaValue by row position, not by the index number read into ParaIndex, which is
         ' only echoed. The parameter file must therefore list parameters 1, 2, 3 ... in order with
         ' no gaps, and hold no more than 475 rows.
         While Not EOF(20)
-            Input(20, ia(i))
-            Input(20, ib(i))
+            Input(20, ParaIndex(i))
+            Input(20, ParaNames(i))
             Input(20, ParaValue(i))
-            If tempo = True Then PrintLine(21, i, ia(i), " ", ib(i), " ", ParaValue(i))
+            If EchoFlag = True Then PrintLine(21, i, ParaIndex(i), " ", ParaNames(i), " ", ParaValue(i))
             i += 1
         End While
 
@@ -1044,11 +1044,11 @@ Partial Module MondrianMod1
         For isp = 1 To 5
             Input(22, k)
             Input(22, SppName(isp))                 ' Species name
-            Input(22, ic(isp))
+            Input(22, SppInitPresent(isp))
             Input(22, SppInitNum(isp))      ' number of initial individuals in each cohort
             ' The in-use flag only clears the cohort count. SppBckgndNum is read regardless, so a
             ' species switched off here can still get background plants.
-            If ic(isp) = 0 Then SppInitNum(isp) = 0  ' A way of turning the species OFF
+            If SppInitPresent(isp) = 0 Then SppInitNum(isp) = 0  ' A way of turning the species OFF
             Input(22, SppInitYr(isp))       ' Year that cohorts of new individuals will be created
             Input(22, SppInitCohorts(isp))  ' Number of successive cohorts that will be created
             Input(22, SppInitInterval(isp)) ' Time interval (in years) between creation of cohorts
@@ -1073,8 +1073,8 @@ Partial Module MondrianMod1
             FileOpen(23, batchfile, OpenMode.Input)                   ' Batch run input file
             Input(23, OutputComments(9))       ' User batch comments from input file
             Input(23, OutputComments(10))
-            If tempo = True Then rfh = outputfolder & "\MondrianBatchOut.txt"
-            FileOpen(24, rfh, OpenMode.Output)                        ' For storing a list of variables used in Batch Run output
+            If EchoFlag = True Then BatchOutFile = outputfolder & "\MondrianBatchOut.txt"
+            FileOpen(24, BatchOutFile, OpenMode.Output)                        ' For storing a list of variables used in Batch Run output
 
             ' The batch header lists up to 15 parameter numbers, and the list ends at the first 0.
             ' For example, 21, 353, 0 ... gives nLRParaChangVars = 2.
@@ -1084,7 +1084,7 @@ Partial Module MondrianMod1
                 Input(23, LRParaChangeIndex(j))
                 If LRParaChangeIndex(j) = 0 And nLRParaChangVars = 15 Then nLRParaChangVars = j - 1
             Next j
-            If tempo = True Then
+            If EchoFlag = True Then
                 Print(24, nParaChangeBLs)
                 Print(24, " ")
                 For j = 1 To 15
@@ -1099,7 +1099,7 @@ Partial Module MondrianMod1
             For j = 1 To 15
                 Input(23, LRParaChangeName(j))
             Next j
-            If tempo = True Then
+            If EchoFlag = True Then
                 Print(24, nParaChangeBLs)
                 Print(24, " ")
                 For j = 1 To 15
@@ -1123,7 +1123,7 @@ Partial Module MondrianMod1
             ' in file order and used as row iinsubset, so the run numbers must go 1, 2, 3 ... with
             ' no gaps. At most 250 rows fit.
             ninsubset = nParaChangeBLs
-            If tempo = True Then
+            If EchoFlag = True Then
                 For i = 1 To ninsubset
                     Print(24, i)
                     Print(24, " ")
@@ -1665,10 +1665,10 @@ Partial Module MondrianMod1
 
         Dim Nupta As Single     ' N uptake, corrected by the nutrient limitation factor [gN]
         Dim BGNupt As Single        ' Total N uptake for the system BG part for one day [gN/m2]
-        Dim inupt As Single     ' BG live C of the individual [gC]
-        Dim preTfact As Single  ' BG live N of the individual [gN]
+        Dim PlantBGC As Single     ' BG live C of the individual [gC]
+        Dim PlantBGN As Single  ' BG live N of the individual [gN]
         Dim BGNupta As Single   ' Potential BG N uptake for one individual ramet for a day [gN]
-        Dim BGNuptadaredo(5, maxindivs) As Single ' The potential uptake before it gets multiplied by the LF [gN]
+        Dim NuptakePot(5, maxindivs) As Single ' The potential uptake before it gets multiplied by the LF [gN]
 
         BGNupt = 0
         Dim inorgN As Single        ' Total potential uptake of all ramets in the current grid sq [gN]
@@ -1684,21 +1684,21 @@ Partial Module MondrianMod1
                 ' Calculate the potential uptake of each individual in that gridsq.
                 For isp = 1 To 5
                     For iind = 1 To iindmax(isp)
-                        inupt = PIP(isp, iind, 3)
-                        preTfact = PIP(isp, iind, 4)
-                        If inupt > 0.0 Then
+                        PlantBGC = PIP(isp, iind, 3)
+                        PlantBGN = PIP(isp, iind, 4)
+                        If PlantBGC > 0.0 Then
                             If (Int(pil(isp, iind, 1) / s) + 1) = ix And (Int(pil(isp, iind, 2) / s) + 1) = iy Then
                                 ' Demand is BG C times relGrate at the BG C:N ratio. It is capped
                                 ' so BG N stays at or below the N of a full-size BG part. BG C 20,
                                 ' relGrate 0.05 and ratio 40 ask for 0.025 g N; but if the cap is
                                 ' 1.25 g and the ramet holds 1.24 g, it asks for only 0.01 g.
-                                BGNupta = inupt * relGrate(isp) / initBGCNrat(isp)
+                                BGNupta = PlantBGC * relGrate(isp) / initBGCNrat(isp)
                                 'The if conditional below makes sure that the plant N in the BG will not exceed max BG plant N
-                                If (BGNupta + preTfact) > maxPlantBGC(isp) / initBGCNrat(isp) Then
-                                    BGNupta = maxPlantBGC(isp) / initBGCNrat(isp) - preTfact
+                                If (BGNupta + PlantBGN) > maxPlantBGC(isp) / initBGCNrat(isp) Then
+                                    BGNupta = maxPlantBGC(isp) / initBGCNrat(isp) - PlantBGN
                                 End If
                                 inorgN += BGNupta
-                                BGNuptadaredo(isp, iind) = BGNupta
+                                NuptakePot(isp, iind) = BGNupta
                             End If
                         End If
                     Next iind
@@ -1716,11 +1716,11 @@ Partial Module MondrianMod1
 
                 For isp = 1 To 5
                     For iind = 1 To iindmax(isp)
-                        inupt = PIP(isp, iind, 3)
-                        preTfact = PIP(isp, iind, 4)
-                        If inupt > 0.0 Then
+                        PlantBGC = PIP(isp, iind, 3)
+                        PlantBGN = PIP(isp, iind, 4)
+                        If PlantBGC > 0.0 Then
                             If (Int(pil(isp, iind, 1) / s) + 1) = ix And (Int(pil(isp, iind, 2) / s) + 1) = iy Then
-                                Nupta = nlf * BGNuptadaredo(isp, iind)
+                                Nupta = nlf * NuptakePot(isp, iind)
                                 If GCP(ix, iy, 3) < 0.0 Then
                                     If GCP(ix, iy, 3) < -0.00001 Then
                                         ErrCount = ErrCount + 1
@@ -2082,15 +2082,15 @@ Partial Module MondrianMod1
         ' Functions:        Calculate the height of the current individual in a species
         ' Called by:        AGPlantGrowth, Litterfall
         ' Calls:            None
-        Dim tempCall As Double    ' AG green C
-        Dim tempClit As Single  ' AG standing dead C
+        Dim AGBio As Double    ' AG green C
+        Dim DVbio As Single  ' AG standing dead C
 
-        tempCall = PIP(ispp, iind, 1)
-        tempClit = PIP(ispp, iind, 6)
+        AGBio = PIP(ispp, iind, 1)
+        DVbio = PIP(ispp, iind, 6)
         ' Height comes from the allometry on total AG dry mass, which is green plus standing dead
         ' C divided by cconcTissue. For example, 20 g C at 0.4 is 50 g, and A = 0.1, B = 0.5 give
         ' 0.1 * 50^0.5, about 0.71 m. Height is capped at 4 m.
-        Phgt(ispp, iind) = AlloBioHgtA(ispp) * (((tempCall + tempClit) / cconcTissue) ^ AlloBioHgtB(ispp))
+        Phgt(ispp, iind) = AlloBioHgtA(ispp) * (((AGBio + DVbio) / cconcTissue) ^ AlloBioHgtB(ispp))
         If Phgt(ispp, iind) > 4.0 Then Phgt(ispp, iind) = 4.0
     End Sub
 
@@ -2139,16 +2139,16 @@ Partial Module MondrianMod1
         Dim PlantAGN As Single  ' AG green N of the parent [gN]
         Dim PlantBGC As Single  ' BG live C of the parent [gC]
         Dim PlantBGN As Single  ' BG live N of the parent [gN]
-        Dim tempvar1x As Single    ' Rhizome growth in the x-distance from the parent [m]
-        Dim tempvar1y As Single     ' Rhizome growth in the y-distance from the parent [m]
-        Dim holdValx As Single      ' Change in growth orientation [rads]
-        Dim holdValy As Single      ' Growth orientation [rads]
+        Dim DirectChangeX As Single    ' Rhizome growth in the x-distance from the parent [m]
+        Dim DirectChangeY As Single     ' Rhizome growth in the y-distance from the parent [m]
+        Dim AngleChange As Single      ' Change in growth orientation [rads]
+        Dim GrowthAngle As Single      ' Growth orientation [rads]
         Dim RanBGmove As Short      ' Random direction of angle variance, positive or negative [-]
 
         Dim RhizCneed As Single     ' Rhizome C cost [gC]
         Dim RhizNneed As Single     ' Rhizome N cost [gN]
-        Dim zpil31 As Single    ' New individual x location [m]
-        Dim zpil32 As Single    ' New individual y location [m]
+        Dim endx As Single    ' New individual x location [m]
+        Dim endy As Single    ' New individual y location [m]
 
         Dim cidistCost As Single    ' Cost of maintaining the rhizome connection [g C]
         For isp = 1 To 5
@@ -2212,35 +2212,35 @@ Partial Module MondrianMod1
                                     ' The genet's direction turns by a random angle of up to
                                     ' MaxVRangle either way and is stored back, so a genet's
                                     ' successive daughters follow a wandering line.
-                                    holdValx = RanBGmove * MaxVRangle(isp) * Rnd()
-                                    holdValy = pga(isp, pgr(isp, iind, 1)) + holdValx ' An angle added onto the genet axis alignment for daughter rhizome orientation
-                                    pga(isp, pgr(isp, iind, 1)) = holdValy
-                                    tempvar1x = (cidist(isp) * Math.Cos(holdValy))
-                                    tempvar1y = (cidist(isp) * Math.Sin(holdValy))
-                                    zpil31 = pil(isp, iind, 1) + tempvar1x
-                                    zpil32 = pil(isp, iind, 2) + tempvar1y
+                                    AngleChange = RanBGmove * MaxVRangle(isp) * Rnd()
+                                    GrowthAngle = pga(isp, pgr(isp, iind, 1)) + AngleChange ' An angle added onto the genet axis alignment for daughter rhizome orientation
+                                    pga(isp, pgr(isp, iind, 1)) = GrowthAngle
+                                    DirectChangeX = (cidist(isp) * Math.Cos(GrowthAngle))
+                                    DirectChangeY = (cidist(isp) * Math.Sin(GrowthAngle))
+                                    endx = pil(isp, iind, 1) + DirectChangeX
+                                    endy = pil(isp, iind, 2) + DirectChangeY
 
                                     ' Keep the daughter rhizome in the grid by wrapping around the grid edges:
-                                    Dim zpiltemp1 As Single     ' X-coord holdval [m]
-                                    Dim zpiltemp2 As Single     ' Y-coord holdval [m]
+                                    Dim excessx As Single     ' x past the far edge of the grid [m]
+                                    Dim excessy As Single     ' y past the far edge of the grid [m]
                                     ' The wrap is applied once, so cidist must be shorter than the
                                     ' grid side. On a 5 m grid, x = 4.8 + 0.5 = 5.3 wraps to 0.3
                                     ' m.
-                                    zpiltemp1 = zpil31 - (GridixMax * s)
-                                    If zpil31 < 0.0 Then
-                                        zpil31 = (GridixMax * s) + zpil31
+                                    excessx = endx - (GridixMax * s)
+                                    If endx < 0.0 Then
+                                        endx = (GridixMax * s) + endx
                                     Else
-                                        If zpiltemp1 > 0.0 Then zpil31 = zpiltemp1
+                                        If excessx > 0.0 Then endx = excessx
                                     End If
-                                    zpiltemp2 = zpil32 - (GridiyMax * s)
-                                    If zpil32 < 0.0 Then
-                                        zpil32 = (GridiyMax * s) + zpil32
+                                    excessy = endy - (GridiyMax * s)
+                                    If endy < 0.0 Then
+                                        endy = (GridiyMax * s) + endy
                                     Else
-                                        If zpiltemp2 > 0.0 Then zpil32 = zpiltemp2
+                                        If excessy > 0.0 Then endy = excessy
                                     End If
 
-                                    pil(isp, iindx, 1) = zpil31
-                                    pil(isp, iindx, 2) = zpil32
+                                    pil(isp, iindx, 1) = endx
+                                    pil(isp, iindx, 2) = endy
                                     pgr(isp, iindx, 1) = pgr(isp, iind, 1)  'genet number: the daughter has the same genet number as the parent rhizome
                                     ' The daughter sits one cohort level above its parent, which
                                     ' FindParent relies on.
@@ -2280,13 +2280,13 @@ Partial Module MondrianMod1
         Dim BioCutLitAGN As Single       ' AG live N above the cutting height [gN]
         Dim BioCutLitSDN As Single       ' AG standing dead N above the cutting height [gN]
 
-        Dim hstart As Single        ' Height of the tallest plant, for use in herbicide treatment loop
+        Dim hgtmax As Single        ' Height of the tallest plant, for use in herbicide treatment loop
         Dim isp As Short            ' Plant species index
         Dim iind As Short            ' Individual index
-        Dim tempear As Single       ' Height [m]
+        Dim BurnStemHgt As Single       ' Height [m]
         Dim Nccrat As Single        ' Standing dead C:N ratio
-        Dim deadagl1es As Single    ' AG green C [gC]
-        Dim deadagn1es As Single    ' AG green N [gN]
+        Dim LiveAGC As Single    ' AG green C [gC]
+        Dim LiveAGN As Single    ' AG green N [gN]
         Dim burnableC As Single
         Dim BurnLitC As Single
         Dim BurnLitRtn As Single
@@ -2300,10 +2300,10 @@ Partial Module MondrianMod1
         If Hbcide = True Then
             ' Herbicide reaches down from the tallest plant, using the Phgt values from the last
             ' AGHeightCalc.
-            hstart = 0.0
+            hgtmax = 0.0
             For isp = 1 To 5
                 For iind = 1 To iindmax(isp)
-                    If Phgt(isp, iind) > hstart Then hstart = Phgt(isp, iind)
+                    If Phgt(isp, iind) > hgtmax Then hgtmax = Phgt(isp, iind)
                 Next iind
             Next isp
         End If
@@ -2404,7 +2404,7 @@ Partial Module MondrianMod1
                         ' Kills plants taller than (tallest - HbcidePen) / 0.9. With the tallest
                         ' at 2.0 m and HbcidePen 0.5 m, plants above 1.67 m die. The kill includes
                         ' the BG part.
-                        If Phgt(isp, iind) > (hstart - HbcidePen) / 0.9 Then
+                        If Phgt(isp, iind) > (hgtmax - HbcidePen) / 0.9 Then
                             PIP(isp, iind, 6) += PIP(isp, iind, 1)
                             PIP(isp, iind, 1) = 0.0
                             PIP(isp, iind, 7) += PIP(isp, iind, 2)
@@ -2417,18 +2417,18 @@ Partial Module MondrianMod1
                 If BurnTr Then
                     For iind = 1 To iindmax(isp)
 
-                        tempear = Phgt(isp, iind)
-                        deadagl1es = PIP(isp, iind, 1)
-                        deadagn1es = PIP(isp, iind, 2)
+                        BurnStemHgt = Phgt(isp, iind)
+                        LiveAGC = PIP(isp, iind, 1)
+                        LiveAGN = PIP(isp, iind, 2)
 
                         ' For a green shoot, the share above BurnTrHeight is affected; of that,
                         ' BurnTrLiveEff burns and the rest is killed and falls as litter. A 1.0 m
                         ' shoot with a burn height of 0.2 m and efficiency 0.75 burns 60% and
                         ' drops 20%. An efficiency outside 0 to 1 is logged as error 38, and the
                         ' whole affected share burns.
-                        If deadagl1es > 0.0 Then
-                            If tempear > BurnTrHeight Then
-                                burnableC = (tempear - BurnTrHeight) / tempear
+                        If LiveAGC > 0.0 Then
+                            If BurnStemHgt > BurnTrHeight Then
+                                burnableC = (BurnStemHgt - BurnTrHeight) / BurnStemHgt
                             Else
                                 burnableC = 0.0
                             End If
@@ -2446,16 +2446,16 @@ Partial Module MondrianMod1
                                 BurnLitRtnScale = 0.0
                             End If
 
-                            BurnLitC = BurnLitATScale * deadagl1es
-                            BurnLitRtn = BurnLitRtnScale * deadagl1es
+                            BurnLitC = BurnLitATScale * LiveAGC
+                            BurnLitRtn = BurnLitRtnScale * LiveAGC
                             ' Burned N is split: BurnTrNVol leaves to the air, and the rest
                             ' returns to RNP as mineral N.
-                            BurnLitAtm = BurnTrNVol * BurnLitC * deadagn1es / deadagl1es
-                            BurnLitCN = (1 - BurnTrNVol) * BurnLitC * deadagn1es / deadagl1es
+                            BurnLitAtm = BurnTrNVol * BurnLitC * LiveAGN / LiveAGC
+                            BurnLitCN = (1 - BurnTrNVol) * BurnLitC * LiveAGN / LiveAGC
                             ' Next line put in as there was a problem with a NaN
 
                             Try
-                                BurnLitCC = BurnLitRtn * deadagn1es / deadagl1es
+                                BurnLitCC = BurnLitRtn * LiveAGN / LiveAGC
                             Catch ex As Exception
                                 ErrCount = ErrCount + 1
                                 ErrLast = 45
@@ -2480,8 +2480,8 @@ Partial Module MondrianMod1
                         ElseIf PIP(isp, iind, 6) > 0.0 Then
                             ' A plant with only standing dead loses the whole share above
                             ' BurnTrHeight to fire.
-                            If tempear > BurnTrHeight Then
-                                burnableC = (tempear - BurnTrHeight) / tempear
+                            If BurnStemHgt > BurnTrHeight Then
+                                burnableC = (BurnStemHgt - BurnTrHeight) / BurnStemHgt
                             Else
                                 burnableC = 0.0
                             End If
@@ -2632,24 +2632,24 @@ Partial Module MondrianMod1
         ' Export comes off first, so the day's decay works on what is left.
         DetritalExport()  ' Remove a portion of GCP aboveground litter each day [g]:
         Dim TparadayLit As Single     ' Daily temperature effect on litter decomposition rate [-]
-        Dim tempspp As Single     ' Annual average temperature [deg C]
-        Dim tempdayx As Single    ' Daily temperature passed on for the OM decomposition rates [deg C]
+        Dim TambAnnAvg As Single     ' Annual average temperature [deg C]
+        Dim TdayOM As Single    ' Daily temperature passed on for the OM decomposition rates [deg C]
         ' Annual temperature for the year, interpolated between the start and end values
-        tempspp = TambAnnAvgStart + ((TambAnnAvgEnd - TambAnnAvgStart) * iyr / Runyears)
-        Dim tempdaym As Single    ' Daily temperature used for the litter decomposition rate [deg C]
+        TambAnnAvg = TambAnnAvgStart + ((TambAnnAvgEnd - TambAnnAvgStart) * iyr / Runyears)
+        Dim TdayLit As Single    ' Daily temperature used for the litter decomposition rate [deg C]
         ' The annual mean moves linearly from the start value and reaches TambAnnAvgEnd in the
         ' last year: 20 to 23 over 30 years gives 21 in year 10. The seasonal swing peaks on day
         ' 182.5; 0.01721 rad/day times 365 is about 6.28, one cycle a year.
         If TeffSeas Then
-            tempdaym = tempspp + (TambMaxDev * Math.Cos(((iday - 182.5) * 0.01721)))
-            tempdayx = tempspp + (TambMaxDev * Math.Cos(((iday - 182.5) * 0.01721)))
+            TdayLit = TambAnnAvg + (TambMaxDev * Math.Cos(((iday - 182.5) * 0.01721)))
+            TdayOM = TambAnnAvg + (TambMaxDev * Math.Cos(((iday - 182.5) * 0.01721)))
         Else
-            tempdaym = tempspp
-            tempdayx = tempspp
+            TdayLit = TambAnnAvg
+            TdayOM = TambAnnAvg
         End If
         ' The factor is 1 at 20 deg C, about 2.0 at 30 and about 0.5 at 10.
         If TeffLit Then
-            TparadayLit = Math.Exp(0.06931 * (tempdaym - 20))
+            TparadayLit = Math.Exp(0.06931 * (TdayLit - 20))
         Else
             TparadayLit = 1.0
         End If
@@ -2660,15 +2660,15 @@ Partial Module MondrianMod1
         ' Cycle through all grid coordinates to calculate the state variable changes from the detrital dynamics.
         For ix = 1 To GridixMax
             For iy = 1 To GridiyMax
-                Call DetritalDynCell(ix, iy, iday, TparadayLit, tempdayx)
+                Call DetritalDynCell(ix, iy, iday, TparadayLit, TdayOM)
             Next iy
         Next ix
 
         ' Averages over all cells, used for the next day's burn height in Litterfall.
         AGLThicknessAvg = AGLThicknessSum / ncells
         MUCKThicknessAvg = MUCKThicknessSum / ncells
-        Dim temporgdepth As Single
-        Dim req As Single
+        Dim LitHeight As Single
+        Dim BurnFrac As Single
         Dim BurnLitAT As Single
         Dim BurnLitATM As Single
         Dim BurnLitATC As Single
@@ -2678,14 +2678,14 @@ Partial Module MondrianMod1
             For ix = 1 To GridixMax
                 For iy = 1 To GridiyMax
                     VertDimCalcs(ix, iy)
-                    temporgdepth = AGLvertdim(1) - AGLvertdim(2)
-                    If BurnTrHeight < temporgdepth And temporgdepth > 0.0 Then
-                        req = (temporgdepth - BurnTrHeight) / temporgdepth
+                    LitHeight = AGLvertdim(1) - AGLvertdim(2)
+                    If BurnTrHeight < LitHeight And LitHeight > 0.0 Then
+                        BurnFrac = (LitHeight - BurnTrHeight) / LitHeight
                     Else
-                        req = 0
+                        BurnFrac = 0
                     End If
-                    If req > 1.0 Then req = 1.0
-                    BurnLitAT = req * GCP(ix, iy, 1)
+                    If BurnFrac > 1.0 Then BurnFrac = 1.0
+                    BurnLitAT = BurnFrac * GCP(ix, iy, 1)
                     If GCP(ix, iy, 1) > 0.0 Then
                         BurnLitATM = BurnTrNVol * BurnLitAT * GCP(ix, iy, 2) / GCP(ix, iy, 1)
                         BurnLitATC = (1 - BurnTrNVol) * BurnLitAT * GCP(ix, iy, 2) / GCP(ix, iy, 1)
@@ -2738,17 +2738,17 @@ Partial Module MondrianMod1
         Dim Cc As Single            ' MSOM C:N ratio [gC/gN]
         Dim msombN As Single        ' N released by MSOM decomposition [gN]
         Dim muckbN As Single        ' N released by MUCK decomposition [gN]
-        Dim jjconvN As Single       ' Excess AG litter N that is mineralized [gN]
-        Dim jjconvC As Single       ' Excess BG litter N that is mineralized [gN]
-        Dim MonSOMN As Single       ' AG litter N above the critical C:N ratio [gN]
-        Dim muckN As Single         ' BG litter N above the critical C:N ratio [gN]
+        Dim AGLNmin As Single       ' Excess AG litter N that is mineralized [gN]
+        Dim BGLNmin As Single       ' Excess BG litter N that is mineralized [gN]
+        Dim AGLNexcess As Single       ' AG litter N above the critical C:N ratio [gN]
+        Dim BGLNexcess As Single         ' BG litter N above the critical C:N ratio [gN]
         Dim bglHumMSOMC As Single   ' Humified BG litter C going to MSOM [gC]
         Dim bglToMSOMC As Single    ' BG litter C going to MSOM [gC]
         Dim litHumC As Single       ' Humified AG litter C going to MUCK [gC]
         Dim bglHumMuckC As Single   ' Humified BG litter C going to MUCK [gC]
         Dim litToMuckC As Single    ' AG litter C going to MUCK [gC]
         Dim bglToMuckC As Single    ' BG litter C going to MUCK [gC]
-        Dim userfrac2 As Single     ' Fraction of the BG litter above the MSOM layer [-]
+        Dim BGLAboveProp As Single     ' Fraction of the BG litter above the MSOM layer [-]
         Dim bglHumMSOMN As Single   ' N of the humified BG litter going to MSOM [gN]
         Dim bglToMSOMN As Single    ' N of the BG litter going to MSOM [gN]
         Dim litHumN As Single       ' N of the humified AG litter going to MUCK [gN]
@@ -2758,9 +2758,9 @@ Partial Module MondrianMod1
         Dim muckinw As Single       ' Bioturbated MUCK C going to MSOM [gC]
         Dim muckinwN As Single      ' Bioturbated MUCK N going to MSOM [gN]
         Dim TlitOM As Single        ' Temperature modified by the litter layer [deg C]
-        Dim Sig1 As Single          ' Temperature effect on MUCK and MSOM decomposition [-]
-        Dim litterRat As Single     ' Proportion of the AG litter layer below the water level [-]
-        Dim muck1Rat As Single      ' Proportion of the BG litter layer below the water level [-]
+        Dim TfactOM As Single          ' Temperature effect on MUCK and MSOM decomposition [-]
+        Dim AGLAnFrac As Single     ' Proportion of the AG litter layer below the water level [-]
+        Dim BGLAnFrac As Single      ' Proportion of the BG litter layer below the water level [-]
         Dim wlvlratio As Single     ' Proportion of the MUCK layer below the water level [-]
         Dim msomwlvlratio As Single ' Proportion of the MSOM layer above the water level [-]
 
@@ -2778,14 +2778,14 @@ Partial Module MondrianMod1
         AGLThicknessSum += (AGLvertdim(1) - AGLvertdim(2))
         MUCKThicknessSum += MUCKvertdim(1)
 
-        ' userfrac2 is the share of BG litter lying above 0 m, in the MUCK zone; the rest lies in
+        ' BGLAboveProp is the share of BG litter lying above 0 m, in the MUCK zone; the rest lies in
         ' MSOM. Litter from 0.05 m down to -0.15 m gives 0.05 / 0.2 = 0.25.
         If BGLvertdim(2) >= 0.0 Then
-            userfrac2 = 1.0
+            BGLAboveProp = 1.0
         Else
-            userfrac2 = (BGLvertdim(1) / (BGLvertdim(1) - BGLvertdim(2)))
+            BGLAboveProp = (BGLvertdim(1) / (BGLvertdim(1) - BGLvertdim(2)))
         End If
-        If userfrac2 > 1.0 Or userfrac2 < 0.0 Then
+        If BGLAboveProp > 1.0 Or BGLAboveProp < 0.0 Then
             ErrLast = 20
             ErrCount = ErrCount + 1
         End If
@@ -2803,15 +2803,15 @@ Partial Module MondrianMod1
 
         ' Calculate the effect of temperature on MUCK and MSOM decomposition rates.
         If TeffOM = True Then
-            Sig1 = Math.Exp(0.06931 * (If(TeffLitOM, TlitOM, TdayOM) - 20))
+            TfactOM = Math.Exp(0.06931 * (If(TeffLitOM, TlitOM, TdayOM) - 20))
         Else
-            Sig1 = 1.0
+            TfactOM = 1.0
         End If
 
         ' Daily first-order loss is 1 - exp(-k/365), so k = 0.1 per year removes about 0.027% a
         ' day.
-        muckbloss = GCP(ix, iy, 9) * Sig1 * (1 - Math.Exp(-kMUCK / 365))
-        msombloss = GCP(ix, iy, 5) * Sig1 * (1 - Math.Exp(-kMSOM / 365))
+        muckbloss = GCP(ix, iy, 9) * TfactOM * (1 - Math.Exp(-kMUCK / 365))
+        msombloss = GCP(ix, iy, 5) * TfactOM * (1 - Math.Exp(-kMSOM / 365))
 
         ' The submerged share of MUCK decays at MuckAnmod times the rate. Water at 0.02 m over
         ' 0.05 m of MUCK gives a share of 0.4, and MuckAnmod 0.5 gives a factor of 0.4 * 0.5 + 0.6
@@ -2852,22 +2852,22 @@ Partial Module MondrianMod1
         ' moves to MUCK. A loss of 1 g, half submerged, with LitAnmod 0.4 gives 0.7 g respired and
         ' 0.3 g to MUCK.
         If TrailAvgWlvl > AGLvertdim(2) Then
-            litterRat = (TrailAvgWlvl - AGLvertdim(2)) / (AGLvertdim(1) - AGLvertdim(2))
-            If litterRat > 1.0 Then litterRat = 1.0
-            litResp = litloss * ((litterRat * LitAnmod) + (1 - litterRat))
+            AGLAnFrac = (TrailAvgWlvl - AGLvertdim(2)) / (AGLvertdim(1) - AGLvertdim(2))
+            If AGLAnFrac > 1.0 Then AGLAnFrac = 1.0
+            litResp = litloss * ((AGLAnFrac * LitAnmod) + (1 - AGLAnFrac))
             litToMuckC = litloss - litResp
             litToMuckN = litToMuckC * GCP(ix, iy, 2) / GCP(ix, iy, 1)
         Else
             litResp = litloss
         End If
         ' BG litter does the same, and its unrespired part is split between MUCK and MSOM by
-        ' userfrac2.
+        ' BGLAboveProp.
         If TrailAvgWlvl > BGLvertdim(2) Then
-            muck1Rat = (TrailAvgWlvl - BGLvertdim(2)) / (BGLvertdim(1) - BGLvertdim(2))
-            If muck1Rat > 1.0 Then muck1Rat = 1.0
-            litbResp = litbloss * ((muck1Rat * LitAnmod) + (1 - muck1Rat))
-            bglToMuckC = userfrac2 * (litbloss - litbResp)
-            bglToMSOMC = (1 - userfrac2) * (litbloss - litbResp)
+            BGLAnFrac = (TrailAvgWlvl - BGLvertdim(2)) / (BGLvertdim(1) - BGLvertdim(2))
+            If BGLAnFrac > 1.0 Then BGLAnFrac = 1.0
+            litbResp = litbloss * ((BGLAnFrac * LitAnmod) + (1 - BGLAnFrac))
+            bglToMuckC = BGLAboveProp * (litbloss - litbResp)
+            bglToMSOMC = (1 - BGLAboveProp) * (litbloss - litbResp)
             bglToMuckN = bglToMuckC * GCP(ix, iy, 8) / GCP(ix, iy, 7)
             bglToMSOMN = bglToMSOMC * GCP(ix, iy, 8) / GCP(ix, iy, 7)
         Else
@@ -2890,8 +2890,8 @@ Partial Module MondrianMod1
             litHumN = 0
         End If
         If GCP(ix, iy, 7) / GCP(ix, iy, 8) <= HumifCNrat Then
-            bglHumMuckC = litbResp * GCPhumProp * userfrac2
-            bglHumMSOMC = litbResp * GCPhumProp * (1 - userfrac2)
+            bglHumMuckC = litbResp * GCPhumProp * BGLAboveProp
+            bglHumMSOMC = litbResp * GCPhumProp * (1 - BGLAboveProp)
             bglHumMuckN = bglHumMuckC / HumifCNrat
             bglHumMSOMN = bglHumMSOMC / HumifCNrat
         Else
@@ -2922,35 +2922,35 @@ Partial Module MondrianMod1
         End If
 
         ' Litter N in excess of the critical C:N ratio is mineralized
-        MonSOMN = GCP(ix, iy, 2) - litHumN - (GCP(ix, iy, 1) - litResp - litHumC) / LitCritCNRat
+        AGLNexcess = GCP(ix, iy, 2) - litHumN - (GCP(ix, iy, 1) - litResp - litHumC) / LitCritCNRat
         ' Litter N beyond what the remaining litter C holds at LitCritCNRat is mineralized. With
         ' 98 g C left at a ratio of 50, 1.96 g N is needed, so 3 g N releases 1.04 g.
-        If MonSOMN > 0.0 Then jjconvN = MonSOMN
-        muckN = GCP(ix, iy, 8) - bglHumMSOMN - bglHumMuckN - (GCP(ix, iy, 7) - litbResp - bglHumMSOMC - bglHumMuckC) / LitCritCNRat
-        If muckN > 0.0 Then jjconvC = muckN
+        If AGLNexcess > 0.0 Then AGLNmin = AGLNexcess
+        BGLNexcess = GCP(ix, iy, 8) - bglHumMSOMN - bglHumMuckN - (GCP(ix, iy, 7) - litbResp - bglHumMSOMC - bglHumMuckC) / LitCritCNRat
+        If BGLNexcess > 0.0 Then BGLNmin = BGLNexcess
 
         GCP(ix, iy, 1) = GCP(ix, iy, 1) - litResp - litHumC - litToMuckC
         GCP(ix, iy, 7) = GCP(ix, iy, 7) - litbResp - bglHumMuckC - bglHumMSOMC - bglToMuckC - bglToMSOMC
         GCP(ix, iy, 2) = GCP(ix, iy, 2) - litHumN - litToMuckN
 
         ' Mineralization leaves at least 0.0001 g N in each litter pool.
-        If jjconvN > GCP(ix, iy, 2) Then
+        If AGLNmin > GCP(ix, iy, 2) Then
             If GCP(ix, iy, 2) > 0.0001 Then
-                jjconvN = GCP(ix, iy, 2) - 0.0001
+                AGLNmin = GCP(ix, iy, 2) - 0.0001
             Else
-                jjconvN = 0.0
+                AGLNmin = 0.0
             End If
         End If
         GCP(ix, iy, 8) = GCP(ix, iy, 8) - bglHumMSOMN - bglHumMuckN - bglToMSOMN - bglToMuckN
-        If jjconvC > GCP(ix, iy, 8) Then
+        If BGLNmin > GCP(ix, iy, 8) Then
             If GCP(ix, iy, 8) > 0.0001 Then
-                jjconvC = GCP(ix, iy, 8) - 0.0001
+                BGLNmin = GCP(ix, iy, 8) - 0.0001
             Else
-                jjconvC = 0.0
+                BGLNmin = 0.0
             End If
         End If
-        GCP(ix, iy, 2) -= jjconvN
-        GCP(ix, iy, 8) -= jjconvC
+        GCP(ix, iy, 2) -= AGLNmin
+        GCP(ix, iy, 8) -= BGLNmin
         Try
             GCP(ix, iy, 6) = GCP(ix, iy, 6) - msombN + bglHumMSOMN + bglToMSOMN + muckinwN
         Catch ex As Exception
@@ -2959,7 +2959,7 @@ Partial Module MondrianMod1
         End Try
         ' All mineralized N goes to the cell's inorganic pool, where BGNUptake and NutrientTrans
         ' reach it.
-        GCP(ix, iy, 3) = GCP(ix, iy, 3) + muckbN + msombN + jjconvN + jjconvC
+        GCP(ix, iy, 3) = GCP(ix, iy, 3) + muckbN + msombN + AGLNmin + BGLNmin
 
         GCP(ix, iy, 5) = GCP(ix, iy, 5) - msombloss + bglHumMSOMC + bglToMSOMC + muckinw
 
@@ -2975,11 +2975,11 @@ Partial Module MondrianMod1
         Call GCPEcheck(ix, iy)  'Check for bad Grid Square values
         ' The ratios must lie between 0 and 1; any ratio out of range, or a negative loss, is
         ' logged as error 19.
-        If litterRat < 0.0 Or litterRat > 1.0 Then
+        If AGLAnFrac < 0.0 Or AGLAnFrac > 1.0 Then
             ErrCount = ErrCount + 1
             ErrLast = 19
         End If
-        If muck1Rat < 0.0 Or muck1Rat > 1.0 Then
+        If BGLAnFrac < 0.0 Or BGLAnFrac > 1.0 Then
             ErrCount = ErrCount + 1
             ErrLast = 19
         End If
@@ -2997,7 +2997,7 @@ Partial Module MondrianMod1
         End If
 
         ' Daily summaries are per m2 of the whole grid.
-        LitNminGCPDay += ((jjconvN + jjconvC) / GridArea)
+        LitNminGCPDay += ((AGLNmin + BGLNmin) / GridArea)
         MSOMNminGCPDay += (msombN / GridArea)
         MUCKNminGCPDay += (muckbN / GridArea)
         CtoMSOMDay += (bglHumMSOMC / GridArea)
@@ -3188,8 +3188,8 @@ Partial Module MondrianMod1
     Private Sub DetritalExport()
         Dim ix As Short
         Dim iy As Short
-        Dim tempexLC As Single    ' Amount of litter exported [gC]
-        Dim tempexLN As Single        ' Amount of litter exported [gN]
+        Dim LocalExpC As Single    ' Amount of litter exported [gC]
+        Dim LocalExpN As Single        ' Amount of litter exported [gN]
         Dim YrtotalLC As Single   ' Total C exported today [gC]
         Dim YrtotalLN As Single   ' Total N exported today [gN]
 
@@ -3197,12 +3197,12 @@ Partial Module MondrianMod1
             For iy = 1 To GridiyMax
                 ' A daily share of DetExpProp / 365 of AG litter C and N leaves: DetExpProp 0.365
                 ' removes 0.1% a day.
-                tempexLC = (GCP(ix, iy, 1) * DetExpProp / 365)
-                tempexLN = (GCP(ix, iy, 2) * DetExpProp / 365)
-                GCP(ix, iy, 1) = GCP(ix, iy, 1) - tempexLC
-                GCP(ix, iy, 2) = GCP(ix, iy, 2) - tempexLN
-                YrtotalLC += tempexLC
-                YrtotalLN += tempexLN
+                LocalExpC = (GCP(ix, iy, 1) * DetExpProp / 365)
+                LocalExpN = (GCP(ix, iy, 2) * DetExpProp / 365)
+                GCP(ix, iy, 1) = GCP(ix, iy, 1) - LocalExpC
+                GCP(ix, iy, 2) = GCP(ix, iy, 2) - LocalExpN
+                YrtotalLC += LocalExpC
+                YrtotalLN += LocalExpN
             Next iy
         Next ix
 
@@ -3274,15 +3274,15 @@ Partial Module MondrianMod1
         Next
 
         ' Names of the parameters changed in a batch set of runs, for the output file 11 header
-        Dim StC00 As String
+        Dim fileallvars As String
         If LargeRunSet Then
-            StC00 = LRParaChangeName(1) & " " & LRParaChangeName(2) & " " & LRParaChangeName(3) & " " &
+            fileallvars = LRParaChangeName(1) & " " & LRParaChangeName(2) & " " & LRParaChangeName(3) & " " &
              LRParaChangeName(4) & " " & LRParaChangeName(5) & " " & LRParaChangeName(6) & " " &
              LRParaChangeName(7) & " " & LRParaChangeName(8) & " " & LRParaChangeName(9) & " " &
              LRParaChangeName(10) & " " & LRParaChangeName(11) & " " & LRParaChangeName(12) & " " & LRParaChangeName(13) &
              " " & LRParaChangeName(14) & " " & LRParaChangeName(15)
         Else
-            StC00 = "  n/a     n/a     n/a     n/a     n/a     n/a     n/a     n/a     n/a     n/a     n/a     n/a     n/a     n/a     n/a"
+            fileallvars = "  n/a     n/a     n/a     n/a     n/a     n/a     n/a     n/a     n/a     n/a     n/a     n/a     n/a     n/a     n/a"
         End If
 
 
@@ -3290,7 +3290,7 @@ Partial Module MondrianMod1
 
             PrintLine(11, "i yr  density density density density density  ABNPP   ABNPP   ABNPP   ABNPP   ABNPP   ANPP    ANPP    ANPP    ANPP    ANPP     spp1    spp1    spp1    spp1    spp2    spp2    spp2    spp2    spp3    spp3    spp3    spp3    spp4    spp4    spp4    spp4    spp5    spp5    spp5    spp5    PIP     PIP     GCP     GCP     GCP     GCP     GCP     GCP     GCP     GCP     GCP     GCP     GCP     GCP     RNP    Ecos      N       N       N       N       N       N       N       N      N        N       N       N       C       C       C       C       C       C       C       C       C       C     CBal    NBal    ErrCt  ErrLast sppcomb  iin-   ")
 
-            PrintLine(11, "       spp1    spp2    spp3    spp4    spp5    spp1    spp2    spp3    spp4    spp5    spp1    spp2    spp3    spp4    spp5    C sum   N sum  PBGCNN   RGRLM   C sum   N sum  PBGCNN   RGRLM   C sum   N sum  PBGCNN   RGRLM   C sum   N sum  PBGCNN   RGRLM   C sum   N sum  PBGCNN   RGRLM   C sum   N sum  AGlit C AGlit N AGlit t BGlit C BGlit N BGlit t  MUCK C  MUCK N  MUCK t MSOM C  MSOM N  IN sum    IN     C tot   influx  hydexp  detexp min,lit minMUCK minMSOM  trans   uptake AGlitf  BGlitf  reten,l  reten   ABNPP    NEP   HetResp AGgrow  BGalloc AGlitf  BGlitf  detexp  to MSOM to MUCK                                         subset  " & StC00)
+            PrintLine(11, "       spp1    spp2    spp3    spp4    spp5    spp1    spp2    spp3    spp4    spp5    spp1    spp2    spp3    spp4    spp5    C sum   N sum  PBGCNN   RGRLM   C sum   N sum  PBGCNN   RGRLM   C sum   N sum  PBGCNN   RGRLM   C sum   N sum  PBGCNN   RGRLM   C sum   N sum  PBGCNN   RGRLM   C sum   N sum  AGlit C AGlit N AGlit t BGlit C BGlit N BGlit t  MUCK C  MUCK N  MUCK t MSOM C  MSOM N  IN sum    IN     C tot   influx  hydexp  detexp min,lit minMUCK minMSOM  trans   uptake AGlitf  BGlitf  reten,l  reten   ABNPP    NEP   HetResp AGgrow  BGalloc AGlitf  BGlitf  detexp  to MSOM to MUCK                                         subset  " & fileallvars)
 
             PrintLine(11, "      [n/m2]  [n/m2]  [n/m2]  [n/m2]  [n/m2]  [gC/m2y][gC/m2y][gC/m2y][gC/m2y][gC/m2y][gC/m2y][gC/m2y][gC/m2y][gC/m2y][gC/m2y] [g C]   [g N]   [avg]   [avg]   [g C]   [g N]   [avg]   [avg]   [g C]   [g N]   [avg]   [avg]   [g C]   [g N]   [avg]   [avg]   [g C]   [g N]   [avg]   [avg]  [gC/m2] [gN/m2] [gC/m2] [gN/m2]   [m]   [gC/m2] [gN/m2]   [m]   [gC/m2] [gN/m2]   [m]   [gC/m2] [gN/m2] [gN/m2] [gN/m2] [gC/m2] [gN/m2y][gN/m2y][gN/m2y][gN/m2y][gN/m2y][gN/m2y][gN/m2y][gN/m2y][gN/m2y][gN/m2y]                [gC/m2y][gC/m2y][gC/m2y][gC/m2y][gC/m2y][gC/m2y][gC/m2y][gC/m2y][gC/m2y][gC/m2y] [g C]   [g N]")
 
@@ -3300,21 +3300,20 @@ Partial Module MondrianMod1
 
         ' Do output file 11.
         ' Find the annual average PropBGCNneed and RGR light modifier
-        Dim iSPPmj As Short
         ' File 11 gets one row per year per run, on day 365.
         If iday = 365 Then
-            For iSPPmj = 1 To 5
-                If PropBGCNneedAnnNum(iSPPmj) > 0 Then
-                    PropBGCNneedAnnAvg(iSPPmj) = PropBGCNneedAnnTot(iSPPmj) / PropBGCNneedAnnNum(iSPPmj)
+            For isp = 1 To 5
+                If PropBGCNneedAnnNum(isp) > 0 Then
+                    PropBGCNneedAnnAvg(isp) = PropBGCNneedAnnTot(isp) / PropBGCNneedAnnNum(isp)
                 Else
-                    PropBGCNneedAnnAvg(iSPPmj) = 0.0
+                    PropBGCNneedAnnAvg(isp) = 0.0
                 End If
-                If RGRLgtModNum(iSPPmj) > 0 Then
-                    RGRLgtModAvg(iSPPmj) = RGRLgtModSum(iSPPmj) / RGRLgtModNum(iSPPmj)
+                If RGRLgtModNum(isp) > 0 Then
+                    RGRLgtModAvg(isp) = RGRLgtModSum(isp) / RGRLgtModNum(isp)
                 Else
-                    RGRLgtModAvg(iSPPmj) = 0.0
+                    RGRLgtModAvg(isp) = 0.0
                 End If
-            Next iSPPmj
+            Next isp
 
             ' N retention ratios: 1 - (N exported / N inflow)
             Dim NSINEratC As Single
