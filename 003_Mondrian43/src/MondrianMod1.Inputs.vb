@@ -67,7 +67,7 @@ Partial Module MondrianMod1
         FileOpen(25, scenariofile, OpenMode.Input)
         Input(25, OutputComments(12))
         Input(25, OutputComments(13))
-        For ScenYear = 1 To 100
+        For ScenYear = 1 To maxyrs
             For ScenDay = 1 To 365
                 ' The year and day read from each row overwrite the loop counters, so each row is
                 ' stored at the position it names and the loops resume from there. Rows must

@@ -1,17 +1,5 @@
 Partial Module MondrianMod1
 
-#Region "Variables related to ecosystem level processes and conditions"
-    'Variables stored from important model inputs
-    'Variables that are computed each year of the model run, but are not used from year to year.
-    'Variables that begin and end each year with the same value when there is no mgmt to change them set
-#End Region
-
-#Region "Variables related to computational stuff that keeps track of errors or triggers exact model ending when needed."
-#End Region
-
-#Region "Variables that are cumulative throughout the year of computations, but keep zero values from year to year as the year begins, and which may be used again within the same year"
-#End Region
-
 #Region "Nutrient Transformations Subsection"
     Private Sub NutrientTrans()
         'This subroutine transforms labile soil N to recalcitrant soil N

@@ -315,15 +315,15 @@ Partial Module MondrianMod1
     Dim NH4vertdim(2) As Single        '-- layer dimensions for NH4 (depth from surface to bottom of MUCK: total GW level).  
     Dim NO3vertdim(2) As Single        '-- layer dimensions for NO3 (depth from surface to bottom of MUCK: total GW level).
     '-- define vertical and horizontal dimension array for all input land data provided by user
-    Dim Waterlvl(0 To 100, 0 To 365) As Single     '-- horizontal array for baseline water level (depth = negative height)
+    Dim Waterlvl(0 To maxyrs, 0 To 365) As Single     '-- horizontal array for baseline water level (depth = negative height)
     Dim WaterlvlLast5days(5) As Single         '-- array of sums of last 5 days of water level.  Used to put biomass in cells above the water.
-    Dim NH4NinputLand(0 To 100, 0 To 365) As Single '-- (mg/l)    horizontal array for baseline NH4 input from external source
-    Dim NO3NinputLand(0 To 100, 0 To 365) As Single '-- (mg/l)   horizontal array for baseline NO3 input from external source
-    Dim FlushProp(0 To 100, 0 To 365) As Single     '-- proportion of flow passing through cell per hour.  
+    Dim NH4NinputLand(0 To maxyrs, 0 To 365) As Single '-- (mg/l)    horizontal array for baseline NH4 input from external source
+    Dim NO3NinputLand(0 To maxyrs, 0 To 365) As Single '-- (mg/l)   horizontal array for baseline NO3 input from external source
+    Dim FlushProp(0 To maxyrs, 0 To 365) As Single     '-- proportion of flow passing through cell per hour.  
     'Linear fn of biom in cell and veg reduction of flow.  (Zero if no vegetation.)
     '-- management
-    Dim MowTmt(0 To 100, 0 To 365) As Int32         '--  mowing treatment category in LFA in m2.  -1 = no mowing.  > 0 is number of available (can increase with greater water levels) mowing treatment categories.
-    Dim MowHeight(0 To 100, 0 To 365) As Single        '-- amount of live biomass height removed by mowing.  (m)
+    Dim MowTmt(0 To maxyrs, 0 To 365) As Int32         '--  mowing treatment category in LFA in m2.  -1 = no mowing.  > 0 is number of available (can increase with greater water levels) mowing treatment categories.
+    Dim MowHeight(0 To maxyrs, 0 To 365) As Single        '-- amount of live biomass height removed by mowing.  (m)
     Dim BioCutDay(5) As Int16          '-- what is the dayindex of biomass cutting on the previous year.
     Dim HbcideDay(5) As Int16          '-- what is the dayindex of herbicide application on the previous year.
     Dim BurnTrDay(5) As Int16          '-- what is the dayindex of burning management on the previous year.
