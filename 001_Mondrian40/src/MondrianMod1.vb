@@ -2735,7 +2735,7 @@ Partial Module MondrianMod1
         Dim litbResp As Single      ' BG litter C respired [gC]
         Dim litloss As Single       ' AG litter C lost [gC]
         Dim litbloss As Single      ' BG litter C lost [gC]
-        Dim Cc As Single            ' MSOM C:N ratio [gC/gN]
+        Dim MSOMCNrat As Single            ' MSOM C:N ratio [gC/gN]
         Dim msombN As Single        ' N released by MSOM decomposition [gN]
         Dim muckbN As Single        ' N released by MUCK decomposition [gN]
         Dim AGLNmin As Single       ' Excess AG litter N that is mineralized [gN]
@@ -2792,9 +2792,9 @@ Partial Module MondrianMod1
 
         ' An MSOM pool with no N is logged as error 39.
         If GCP(ix, iy, 6) > 0.0 Then
-            Cc = GCP(ix, iy, 5) / GCP(ix, iy, 6)
+            MSOMCNrat = GCP(ix, iy, 5) / GCP(ix, iy, 6)
         Else
-            Cc = 1000
+            MSOMCNrat = 1000
             ErrCount = ErrCount + 1
             ErrLast = 39
         End If

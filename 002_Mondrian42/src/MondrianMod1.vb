@@ -341,12 +341,12 @@ Module MondrianMod1
     Public Graphvars As Short
     Public GraphBackColor As Short
 
-    Public outfile11 As String  'Declare in frmInitial
-    Public outfile12 As String  'Declare in frmInitial
-    Public outfile13 As String  'Declare in frmInitial
-    Public outfile14 As String  'Declare in frmInitial
-    Public outfile15 As String  'Declare in frmInitial
-    Public outfile16 As String  'Declare in frmInitial
+    Public outfile11 As String  'Set in frmIntfcMain.SetOutput
+    Public outfile12 As String  'Set in frmIntfcMain.SetOutput
+    Public outfile13 As String  'Set in frmIntfcMain.SetOutput
+    Public outfile14 As String  'Set in frmIntfcMain.SetOutput
+    Public outfile15 As String  'Set in frmIntfcMain.SetOutput
+    Public outfile16 As String  'Set in frmIntfcMain.SetOutput
     Public parafile As String
     Public seedfile As String
     Public scenariofile As String
@@ -961,7 +961,7 @@ Module MondrianMod1
         Next iyr
         FileClose(25)
 
-        Dim lototaln As Short
+        Dim RowLabel As Short
 
         If LargeRunSet = True Then
             '*** New read-in procedure for Large Run Set Batch input file, mfmod10p18.
@@ -991,13 +991,13 @@ Module MondrianMod1
                 PrintLine(24)
             End If  'end print out the Change Index numbers
             'Read-in LRS Parameters Change Names
-            Input(23, lototaln)
+            Input(23, RowLabel)
             For i = 1 To 15
                 Input(23, LRParaChangeName(i))
             Next i
             'Print out LRS Parameters Change Names
             If parainputdesired = True Then
-                Print(24, lototaln)
+                Print(24, RowLabel)
                 Print(24, " ")
                 For i = 1 To 15
                     Print(24, LRParaChangeName(i))
@@ -1007,7 +1007,7 @@ Module MondrianMod1
             End If  'end print out the Change Names
             'Read-in LRS Parameters Change Values
             For iinsubset = 1 To ninsubset  'loop through LRS Batch values
-                Input(23, lototaln)
+                Input(23, RowLabel)
                 For i = 1 To 15  'loop through change variables for one insubset
                     Input(23, LRParaChangeVals(iinsubset, i))
                 Next i
@@ -2945,46 +2945,46 @@ Module MondrianMod1
         End If
 
         'calc agl and bgl avg litter temps. mfmod10p8.
-        Dim FracAirAGL As Single
-        Dim FracAirBGL As Single
-        Dim FracAirMUCK As Single
-        Dim FracAirMSOM As Single
-        Dim TsrfAir As Single
+        Dim AGLFlood As Single
+        Dim BGLFlood As Single
+        Dim MUCKFlood As Single
+        Dim MSOMFlood As Single
+        Dim Tsrf As Single
         Dim Tsub As Single
         Dim Tdeep As Single
         Dim TMSOM As Single
-        ' Each FracAir value is the share of a layer below today's water level; that share takes
+        ' Each Flood value is the share of a layer below today's water level; that share takes
         ' water temperature and the rest takes air temperature. Example: litter from 0.2 to 0.3
         ' with water at 0.25 gives 0.5, so the surface temperature is halfway between air and
         ' water.
         If WaterlvlDay <= AGLvertdim(2) Then
-            FracAirAGL = 0
+            AGLFlood = 0
         Else
-            FracAirAGL = (WaterlvlDay - AGLvertdim(2)) / (AGLvertdim(1) - AGLvertdim(2))
-            If FracAirAGL > 1 Then FracAirAGL = 1
+            AGLFlood = (WaterlvlDay - AGLvertdim(2)) / (AGLvertdim(1) - AGLvertdim(2))
+            If AGLFlood > 1 Then AGLFlood = 1
         End If
         If WaterlvlDay <= BGLvertdim(2) Then
-            FracAirBGL = 0
+            BGLFlood = 0
         Else
-            FracAirBGL = (WaterlvlDay - BGLvertdim(2)) / (BGLvertdim(1) - BGLvertdim(2))
-            If FracAirBGL > 1 Then FracAirBGL = 1
+            BGLFlood = (WaterlvlDay - BGLvertdim(2)) / (BGLvertdim(1) - BGLvertdim(2))
+            If BGLFlood > 1 Then BGLFlood = 1
         End If
         If WaterlvlDay <= MUCKvertdim(2) Then
-            FracAirMUCK = 0
+            MUCKFlood = 0
         Else
-            FracAirMUCK = (WaterlvlDay - MUCKvertdim(2)) / (MUCKvertdim(1) - MUCKvertdim(2))
-            If FracAirMUCK > 1 Then FracAirMUCK = 1
+            MUCKFlood = (WaterlvlDay - MUCKvertdim(2)) / (MUCKvertdim(1) - MUCKvertdim(2))
+            If MUCKFlood > 1 Then MUCKFlood = 1
         End If
         If WaterlvlDay < MSOMvertdim(2) Then
-            FracAirMSOM = 0
+            MSOMFlood = 0
         Else
-            FracAirMSOM = (WaterlvlDay - MSOMvertdim(2)) / (MSOMvertdim(1) - MSOMvertdim(2))
-            If FracAirMSOM > 1 Then FracAirMSOM = 1
+            MSOMFlood = (WaterlvlDay - MSOMvertdim(2)) / (MSOMvertdim(1) - MSOMvertdim(2))
+            If MSOMFlood > 1 Then MSOMFlood = 1
         End If
-        TsrfAir = (1 - FracAirAGL) * TdayAir + (FracAirAGL * TdayWater)
-        Tsub = (1 - FracAirBGL) * TdayAir + (FracAirBGL * TdayWater)
-        Tdeep = (1 - FracAirMUCK) * TdayAir + (FracAirMUCK * TdayWater)
-        TMSOM = (1 - FracAirMSOM) * TdayAir + (FracAirMSOM * TdayWater)
+        Tsrf = (1 - AGLFlood) * TdayAir + (AGLFlood * TdayWater)
+        Tsub = (1 - BGLFlood) * TdayAir + (BGLFlood * TdayWater)
+        Tdeep = (1 - MUCKFlood) * TdayAir + (MUCKFlood * TdayWater)
+        TMSOM = (1 - MSOMFlood) * TdayAir + (MSOMFlood * TdayWater)
 
         'add litter shading effect on soil temperature during the growing season. mfmod10p14:
         If TeffLitOM = True Then
@@ -3000,7 +3000,7 @@ Module MondrianMod1
         Dim umtodayWater As Single
         ' The rate multiplier is 1 at 20 degrees and doubles for each 10 degrees, since 0.06931 ×
         ' 10 is about ln 2. Example: 30 degrees gives 2.0 and 10 degrees gives 0.5.
-        umtodayAir = Math.Exp(0.06931 * (TsrfAir - 20))
+        umtodayAir = Math.Exp(0.06931 * (Tsrf - 20))
         umtodayWater = Math.Exp(0.06931 * (Tsub - 20))
         Dim udeep As Single
         Dim usub As Single
@@ -3292,11 +3292,11 @@ Module MondrianMod1
             ErrCount = ErrCount + 1
             ErrLast = 46
         End If
-        If FracAirAGL < 0 Or FracAirAGL > 1 Or FracAirBGL < 0 Or FracAirBGL > 1 Then
+        If AGLFlood < 0 Or AGLFlood > 1 Or BGLFlood < 0 Or BGLFlood > 1 Then
             ErrCount = ErrCount + 1
             ErrLast = 47
         End If
-        If FracAirMUCK < 0 Or FracAirMUCK > 1 Or FracAirMSOM < 0 Or FracAirMSOM > 1 Then
+        If MUCKFlood < 0 Or MUCKFlood > 1 Or MSOMFlood < 0 Or MSOMFlood > 1 Then
             ErrCount = ErrCount + 1
             ErrLast = 47
         End If
