@@ -532,7 +532,7 @@ Partial Module MondrianMod1
         ' igen = 99 and maxgenets = 100, two ramets are placed, as genets 99 and 100, but a
         ' request for three is refused.
         If (igen + inumb - 1) > maxgenets Then
-            MsgBox("Mondrian tried to create more than " & CStr(maxgenets) & " genets in species " & CStr(isp) & ". The genets were not created and an error was logged.")
+            MsgBox("Mondrian tried to create more than " & maxgenets & " genets in species " & isp & ". The genets were not created and an error was logged.")
             ErrCount = ErrCount + 1
             ErrLast = 18
             Exit Sub
@@ -609,7 +609,7 @@ Partial Module MondrianMod1
                 ' whole set of runs, since firstErr13 is reset only in SetRunsInit.
                 ErrLast = 13
                 If firstErr13 = False Then
-                    MsgBox("The model tried to create a new ramet for species " & CStr(isp) & " but there was already " & CStr(maxindivs) & " individuals; no space in storage array for another.")
+                    MsgBox("The model tried to create a new ramet for species " & isp & " but there was already " & maxindivs & " individuals; no space in storage array for another.")
                     firstErr13 = True
                 End If
 
@@ -641,7 +641,7 @@ Partial Module MondrianMod1
         Randomize()
 
         If (igen + inumb - 1) > maxgenets Then
-            MsgBox("Mondrian tried to create more than " & CStr(maxgenets) & " genets in species " & CStr(isp) & ". The genets were not created and an error was logged.")
+            MsgBox("Mondrian tried to create more than " & maxgenets & " genets in species " & isp & ". The genets were not created and an error was logged.")
             ErrCount = ErrCount + 1
             ErrLast = 18
             Exit Sub
@@ -699,7 +699,7 @@ Partial Module MondrianMod1
                 ErrCount = ErrCount + 1
                 ErrLast = 13
                 If firstErr13 = False Then
-                    MsgBox("The model tried to create a new ramet for species " & CStr(isp) & " but there was already " & CStr(maxindivs) & " individuals; no space in storage array for another.")
+                    MsgBox("The model tried to create a new ramet for species " & isp & " but there was already " & maxindivs & " individuals; no space in storage array for another.")
                     firstErr13 = True
                 End If
 
@@ -2256,7 +2256,7 @@ Partial Module MondrianMod1
                                     ErrCount = ErrCount + 1
                                     ErrLast = 13
                                     If firstErr13 = False Then
-                                        MsgBox("The model tried to create a new ramet for species " & CStr(isp) & " but there was already " & CStr(maxindivs) & " individuals; no space in storage array for another.")
+                                        MsgBox("The model tried to create a new ramet for species " & isp & " but there was already " & maxindivs & " individuals; no space in storage array for another.")
                                         firstErr13 = True
                                     End If
                                 End If
@@ -3406,7 +3406,7 @@ Partial Module MondrianMod1
             Print(11, TAB(ColPrint(81)), Format(iinsubset, "0"))
             ' All 15 batch columns are printed, including unused ones.
             For i = 1 To 15
-                Print(11, TAB(ColPrint(81 + i)), CStr(LRParaChangeVals(iinsubset, i)) & " ")
+                Print(11, TAB(ColPrint(81 + i)), LRParaChangeVals(iinsubset, i) & " ")
             Next i
             PrintLine(11, TAB(ColPrint(98)), "")
         End If

@@ -733,16 +733,16 @@ Partial Module MondrianMod1
                                             PrintLine(17, TAB(POINTER(11)), Format(pil(k, parent, 2), "0.000"))
                                         Else
                                             ' A zero here marks a parent that is no longer living.
-                                            ' CStr gives "0", not "0.000", so these fields are
+                                            ' It is written as "0", not "0.000", so these fields are
                                             ' narrower than real coordinates.
-                                            Print(17, TAB(POINTER(10)), CStr(0.0#) & ",")
+                                            Print(17, TAB(POINTER(10)), "0,")
                                             PrintLine(17, TAB(POINTER(11)), 0.0#)
                                         End If
                                     Else
                                         ' A parent index of 0 is written the same way as a dead
                                         ' parent, so the two cases cannot be told apart in the
                                         ' file.
-                                        Print(17, TAB(POINTER(10)), CStr(0.0#) & ",")
+                                        Print(17, TAB(POINTER(10)), "0,")
                                         PrintLine(17, TAB(POINTER(11)), 0.0#)
                                     End If
 
