@@ -1660,8 +1660,8 @@ Module MondrianMod1
         Dim iy As Short
         Dim ispp As Short
         Dim iind As Short
-        Dim RNP1 As Single
-        Dim RNP2 As Single
+        Dim NH4uptakeTot As Single
+        Dim NO3uptakeTot As Single
         Dim BGNadd1 As Single
         Dim BGNadd2 As Single
         ' Pass 1 below fills this per-ramet demand and pass 2 reads it for the same cell. It is
@@ -1671,12 +1671,12 @@ Module MondrianMod1
         Dim FracNH4 As Single
         Dim AdjIFac As Single
 
-        RNP1 = 0  '  Uptake sums for NH4
-        RNP2 = 0  '  Uptake sums for NO3
+        NH4uptakeTot = 0  '  Uptake sums for NH4
+        NO3uptakeTot = 0  '  Uptake sums for NO3
         Dim BGNgrate As Single
         Dim ramCimmob As Single
-        Dim Nimnow As Single
-        Dim Nimdaynow As Single
+        Dim BGCnow As Single
+        Dim BGNnow As Single
         ' Every ramet is tested against every cell, so work grows as cells × ramets.
         For ix = 1 To GridixMax
             For iy = 1 To GridiyMax
@@ -1689,18 +1689,18 @@ Module MondrianMod1
 
                         ' Pass 1 sums the N demand of all live ramets whose position falls in this
                         ' cell.
-                        Nimnow = PIP(ispp, iind, 3)
-                        Nimdaynow = PIP(ispp, iind, 4)
-                        If Nimnow > 0 Then
+                        BGCnow = PIP(ispp, iind, 3)
+                        BGNnow = PIP(ispp, iind, 4)
+                        If BGCnow > 0 Then
                             If Int(pil(ispp, iind, 1) / s) + 1 = ix And Int(pil(ispp, iind, 2) / s) + 1 = iy Then
                                 ' Demand is BG C × relGrate converted to N at the initial BG C:N.
                                 ' Example: BG C 2, relGrate 0.05, ratio 40 gives 0.0025.
-                                BGNgrate = Nimnow * relGrate(ispp) / initBGCNrat(ispp)
+                                BGNgrate = BGCnow * relGrate(ispp) / initBGCNrat(ispp)
                                 ' Demand is trimmed so BG N would not pass maxPlantBGC /
                                 ' initBGCNrat. Example: a 4 / 40 = 0.1 cap with 0.099 already held
                                 ' leaves 0.001.
-                                If BGNgrate + Nimdaynow > maxPlantBGC(ispp) / initBGCNrat(ispp) Then
-                                    BGNgrate = maxPlantBGC(ispp) / initBGCNrat(ispp) - Nimdaynow
+                                If BGNgrate + BGNnow > maxPlantBGC(ispp) / initBGCNrat(ispp) Then
+                                    BGNgrate = maxPlantBGC(ispp) / initBGCNrat(ispp) - BGNnow
                                 End If
                                 BGNImobile = BGNImobile + BGNgrate
                                 BGNgrateimmob(ispp, iind) = BGNgrate  'start ragged uptake array here.
@@ -1725,9 +1725,9 @@ Module MondrianMod1
                 For ispp = 1 To 5
                     For iind = 1 To iindmax(ispp)
 
-                        Nimnow = PIP(ispp, iind, 3)
-                        Nimdaynow = PIP(ispp, iind, 4)
-                        If Nimnow > 0 Then
+                        BGCnow = PIP(ispp, iind, 3)
+                        BGNnow = PIP(ispp, iind, 4)
+                        If BGCnow > 0 Then
                             If Int(pil(ispp, iind, 1) / s) + 1 = ix And Int(pil(ispp, iind, 2) / s) + 1 = iy Then
                                 'But keep the uptake functions separate for now, in case we modify this:
                                 BGNadd1 = AdjIFac * FracNH4 * BGNgrateimmob(ispp, iind)  '(add avail inorganic N to plant, NH4)
@@ -1766,8 +1766,8 @@ Module MondrianMod1
                                 If AdjIFac < 1 Then LFASpp(ispp, 1) += 1
 
                                 'tally the BG uptake to daily sums
-                                RNP1 += BGNadd1 / GridArea
-                                RNP2 += BGNadd2 / GridArea
+                                NH4uptakeTot += BGNadd1 / GridArea
+                                NO3uptakeTot += BGNadd2 / GridArea
                             End If 'ramet in grid cell
                         End If 'if PIP(ispp, iind, 3) > 0
                     Next iind
@@ -1776,8 +1776,8 @@ Module MondrianMod1
         Next ix
 
         'add the day's uptake to the yearly totals
-        NH4NUptakeYr += RNP1
-        NO3NUptakeYr += RNP2
+        NH4NUptakeYr += NH4uptakeTot
+        NO3NUptakeYr += NO3uptakeTot
     End Sub
 
     '*** Aboveground Stem Establishment from Parent Transfer
@@ -2152,11 +2152,11 @@ Module MondrianMod1
     Private Sub AGHeightCalc(ByVal ispp As Int32, ByVal iind As Int32)
 
         Dim iAGC As Double  'Live AG C of current individual
-        Dim AGC As Single   'standing dead AG C
+        Dim SDC As Single   'standing dead AG C
 
         iAGC = PIP(ispp, iind, 1)
-        AGC = PIP(ispp, iind, 6)
-        Phgt(ispp, iind) = AlloBioHgtA(ispp) * ((iAGC + AGC) / cconcTissue) ^ AlloBioHgtB(ispp)  'mfmod10p8 coefficient
+        SDC = PIP(ispp, iind, 6)
+        Phgt(ispp, iind) = AlloBioHgtA(ispp) * ((iAGC + SDC) / cconcTissue) ^ AlloBioHgtB(ispp)  'mfmod10p8 coefficient
         'Add approximate maximum height:
         If Phgt(ispp, iind) > 4.0 Then Phgt(ispp, iind) = 4.0
 
@@ -2197,7 +2197,7 @@ Module MondrianMod1
 
         Dim ispp As Short
         Dim iind As Short
-        Dim iharmst As Single
+        Dim iAGC As Single
         Dim iBGC As Single
         Dim iBGN As Single
         Dim ixynew As Short
@@ -2213,8 +2213,8 @@ Module MondrianMod1
                 ' The loop bound is fixed when the loop starts, so ramets created in this pass are
                 ' not visited until the next call.
                 For iind = 1 To iindmax(ispp)
-                    iharmst = PIP(ispp, iind, 1)
-                    If iharmst > 0 Then '  If ramet has ag part, continue
+                    iAGC = PIP(ispp, iind, 1)
+                    If iAGC > 0 Then '  If ramet has ag part, continue
                         iBGC = PIP(ispp, iind, 3)
                         iBGN = PIP(ispp, iind, 4)
                         'calculate transfer of C & N, and effect on ramet N status
@@ -2281,7 +2281,7 @@ Module MondrianMod1
                                 End If
                             End If
                         End If  'end of do only if rhiz transfer enough for ramet with cost of new internode
-                    End If 'end of search iharmst > 0
+                    End If 'end of search iAGC > 0
 
                 Next iind
             Else
@@ -2427,7 +2427,7 @@ Module MondrianMod1
         Dim LivingBioHold As Single
         Dim CReduc As Single
         Dim LOMCLoss As Single
-        Dim NGeneLoss As Single
+        Dim BurnLitN As Single
         Dim NGL As Single
         Dim NSL As Single
         Dim CGL As Single
@@ -2601,24 +2601,24 @@ Module MondrianMod1
                             NGL = BurnTrNVol * CGL * NSs / LivingBioHold 'N volatilized
                             NSL = (1 - BurnTrNVol) * CGL * NSs / LivingBioHold 'N returned to soil
                             Try
-                                NGeneLoss = CSL * NSs / LivingBioHold 'N in unburnt litter
+                                BurnLitN = CSL * NSs / LivingBioHold 'N in unburnt litter
                             Catch ex As Exception
                                 ErrCount = ErrCount + 1
                                 ErrLast = 45
                             End Try
                             If CSL > 0 Then
-                                If NGeneLoss > 0 Then
-                                    LitterfallSpat(CSL, NGeneLoss, ispp, iind)
+                                If BurnLitN > 0 Then
+                                    LitterfallSpat(CSL, BurnLitN, ispp, iind)
                                 Else
                                     ErrCount = ErrCount + 1
                                     ErrLast = 44
                                 End If
                             End If
                             PIP(ispp, iind, 1) = PIP(ispp, iind, 1) - CGL - CSL
-                            PIP(ispp, iind, 2) = PIP(ispp, iind, 2) - NGL - NSL - NGeneLoss
+                            PIP(ispp, iind, 2) = PIP(ispp, iind, 2) - NGL - NSL - BurnLitN
                             'Add daily tallies here.
                             CAGltrfallDay += CSL / GridArea
-                            NAGltrfallDay += NGeneLoss / GridArea
+                            NAGltrfallDay += BurnLitN / GridArea
                         Else : If PIP(ispp, iind, 6) > 0 Then  'standing dead only
                                 If BurnStemHgt > BurnTrHeight Then
                                     Htreduc = (BurnStemHgt - BurnTrHeight) / BurnStemHgt
@@ -2810,9 +2810,9 @@ Module MondrianMod1
         Dim ix As Short
         Dim iy As Short
         Dim Htreduc As Single
-        Dim diff As Single
+        Dim LitHeight As Single
         Dim CReduc As Single
-        Dim NGeneLoss As Single
+        Dim NVolat As Single
         Dim NSoilLoss As Single
         ' Export happens before decomposition, and litter burning happens after it, so burning
         ' uses today's decomposed pools.
@@ -2831,24 +2831,24 @@ Module MondrianMod1
             For ix = 1 To GridixMax
                 For iy = 1 To GridiyMax
                     Call VertDimCalcs(ix, iy)
-                    diff = AGLvertdim(1) - AGLvertdim(2)
-                    If BurnTrHeight < diff And diff > 0 Then
-                        Htreduc = (diff - BurnTrHeight) / diff
+                    LitHeight = AGLvertdim(1) - AGLvertdim(2)
+                    If BurnTrHeight < LitHeight And LitHeight > 0 Then
+                        Htreduc = (LitHeight - BurnTrHeight) / LitHeight
                     Else
                         Htreduc = 0
                     End If
                     If Htreduc > 1 Then Htreduc = 1
                     CReduc = Htreduc * GCP(ix, iy, 1)
                     If GCP(ix, iy, 1) > 0 Then
-                        NGeneLoss = BurnTrNVol * CReduc * GCP(ix, iy, 2) / GCP(ix, iy, 1)
+                        NVolat = BurnTrNVol * CReduc * GCP(ix, iy, 2) / GCP(ix, iy, 1)
                         NSoilLoss = (1 - BurnTrNVol) * CReduc * GCP(ix, iy, 2) / GCP(ix, iy, 1)
                     Else
-                        NGeneLoss = 0
+                        NVolat = 0
                         NSoilLoss = 0
                     End If
                     RNP(1) += NSoilLoss
                     GCP(ix, iy, 1) -= CReduc
-                    GCP(ix, iy, 2) = GCP(ix, iy, 2) - NGeneLoss - NSoilLoss
+                    GCP(ix, iy, 2) = GCP(ix, iy, 2) - NVolat - NSoilLoss
                     If GCP(ix, iy, 2) < 0 Then
                         If GCP(ix, iy, 2) > -0.000001 Then
                             GCP(ix, iy, 2) = 0
@@ -2859,7 +2859,7 @@ Module MondrianMod1
                     End If
                     LitNminGCPDay += NSoilLoss / GridArea
                     EcosCinout -= CReduc
-                    EcosNinout -= NGeneLoss
+                    EcosNinout -= NVolat
 
                 Next iy
             Next ix
