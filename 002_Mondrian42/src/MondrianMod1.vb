@@ -2886,10 +2886,10 @@ Module MondrianMod1
     '*** Detritus Decomposition and Mass Transport Subroutine
     Private Sub DetritalDynCell(ByVal ix As Short, ByVal iy As Short, ByVal iday As Short)
         '*** This is centered at multiple pools and is a FORTRAN mod-like sequential event sim.
-        Dim jCP1 As Single   'MSOM C decay
-        Dim jC21 As Single   'MUCK C decay
-        Dim jNP1 As Single
-        Dim jN21 As Single
+        Dim MSOMCdecomp As Single   'MSOM C decay
+        Dim MUCKCdecomp As Single   'MUCK C decay
+        Dim MSOMNmin As Single
+        Dim MUCKNmin As Single
         Dim AGLqaD As Single
         Dim BGLqaD As Single
         Dim AGLqaA As Single
@@ -2912,11 +2912,11 @@ Module MondrianMod1
         Dim ExcessMN As Single
         Dim ExcessL As Single
         Dim ExcessM As Single
-        Dim Fup As Single
-        Dim FracHumLit As Single
-        Dim FracHumBGL As Single
-        Dim FracHum As Single
-        Dim Fwater As Single
+        Dim BGLAboveProp As Single
+        Dim AGLAnFrac As Single
+        Dim BGLAnFrac As Single
+        Dim MUCKAnFrac As Single
+        Dim MSOMAnFrac As Single
 
         ' VertDimCalcs overwrites the shared vertical-dimension arrays. Every layer depth used
         ' below is for this cell only.
@@ -2933,13 +2933,13 @@ Module MondrianMod1
 
         'Top-of-soil fraction calc.
         If BGLvertdim(2) >= 0 Then
-            ' Fup is the share of the BG litter layer lying above 0, the MUCK/MSOM boundary.
+            ' BGLAboveProp is the share of the BG litter layer lying above 0, the MUCK/MSOM boundary.
             ' Example: top 0.1 and bottom -0.1 give 0.1 / 0.2 = 0.5.
-            Fup = 1
+            BGLAboveProp = 1
         Else
-            Fup = BGLvertdim(1) / (BGLvertdim(1) - BGLvertdim(2))
+            BGLAboveProp = BGLvertdim(1) / (BGLvertdim(1) - BGLvertdim(2))
         End If
-        If Fup > 1 Or Fup < 0 Then
+        If BGLAboveProp > 1 Or BGLAboveProp < 0 Then
             ErrLast = 20
             ErrCount = ErrCount + 1
         End If
@@ -2949,9 +2949,9 @@ Module MondrianMod1
         Dim BGLFlood As Single
         Dim MUCKFlood As Single
         Dim MSOMFlood As Single
-        Dim Tsrf As Single
-        Dim Tsub As Single
-        Dim Tdeep As Single
+        Dim TAGL As Single
+        Dim TBGL As Single
+        Dim TMUCK As Single
         Dim TMSOM As Single
         ' Each Flood value is the share of a layer below today's water level; that share takes
         ' water temperature and the rest takes air temperature. Example: litter from 0.2 to 0.3
@@ -2981,79 +2981,79 @@ Module MondrianMod1
             MSOMFlood = (WaterlvlDay - MSOMvertdim(2)) / (MSOMvertdim(1) - MSOMvertdim(2))
             If MSOMFlood > 1 Then MSOMFlood = 1
         End If
-        Tsrf = (1 - AGLFlood) * TdayAir + (AGLFlood * TdayWater)
-        Tsub = (1 - BGLFlood) * TdayAir + (BGLFlood * TdayWater)
-        Tdeep = (1 - MUCKFlood) * TdayAir + (MUCKFlood * TdayWater)
+        TAGL = (1 - AGLFlood) * TdayAir + (AGLFlood * TdayWater)
+        TBGL = (1 - BGLFlood) * TdayAir + (BGLFlood * TdayWater)
+        TMUCK = (1 - MUCKFlood) * TdayAir + (MUCKFlood * TdayWater)
         TMSOM = (1 - MSOMFlood) * TdayAir + (MSOMFlood * TdayWater)
 
         'add litter shading effect on soil temperature during the growing season. mfmod10p14:
         If TeffLitOM = True Then
             If GSeas = True Then
-                ' Litter shading lowers the deep and MSOM temperatures by TeffLitOMparm per unit
+                ' Litter shading lowers the MUCK and MSOM temperatures by TeffLitOMparm per unit
                 ' of surface litter C per unit area. This applies only in the growing season.
-                Tdeep = Tdeep - TeffLitOMparm * (GCP(ix, iy, 1) / (s ^ 2))
+                TMUCK = TMUCK - TeffLitOMparm * (GCP(ix, iy, 1) / (s ^ 2))
                 TMSOM = TMSOM - TeffLitOMparm * (GCP(ix, iy, 1) / (s ^ 2))
             End If
         End If
 
-        Dim umtodayAir As Single
-        Dim umtodayWater As Single
+        Dim TfactAGL As Single
+        Dim TfactBGL As Single
         ' The rate multiplier is 1 at 20 degrees and doubles for each 10 degrees, since 0.06931 ×
         ' 10 is about ln 2. Example: 30 degrees gives 2.0 and 10 degrees gives 0.5.
-        umtodayAir = Math.Exp(0.06931 * (Tsrf - 20))
-        umtodayWater = Math.Exp(0.06931 * (Tsub - 20))
-        Dim udeep As Single
-        Dim usub As Single
+        TfactAGL = Math.Exp(0.06931 * (TAGL - 20))
+        TfactBGL = Math.Exp(0.06931 * (TBGL - 20))
+        Dim TfactMUCK As Single
+        Dim TfactMSOM As Single
         If TeffOM = True Then
             ' With TeffOM off, MUCK and MSOM decay run at their base rate whatever the
             ' temperature.
-            udeep = Math.Exp(0.06931 * (Tdeep - 20))
-            usub = Math.Exp(0.06931 * (TMSOM - 20))
+            TfactMUCK = Math.Exp(0.06931 * (TMUCK - 20))
+            TfactMSOM = Math.Exp(0.06931 * (TMSOM - 20))
         Else
-            udeep = 1
-            usub = 1
+            TfactMUCK = 1
+            TfactMSOM = 1
         End If
 
         'CtoN calculations.
-        Dim CtoNMUCK As Single
+        Dim MSOMCNrat As Single
         If GCP(ix, iy, 6) > 0 Then
-            CtoNMUCK = GCP(ix, iy, 5) / GCP(ix, iy, 6)
+            MSOMCNrat = GCP(ix, iy, 5) / GCP(ix, iy, 6)
         Else
-            CtoNMUCK = 1000
+            MSOMCNrat = 1000
             ErrCount = ErrCount + 1
             ErrLast = 39
         End If
 
         'calc OM decay of MUCK and MSOM.
-        jC21 = GCP(ix, iy, 9) * udeep * (1 - Math.Exp(-kMUCK / 365))
+        MUCKCdecomp = GCP(ix, iy, 9) * TfactMUCK * (1 - Math.Exp(-kMUCK / 365))
         ' Annual rate constants become daily fractions as 1 - exp(-k / 365). Example: k = 0.365
         ' removes about 0.1% of the pool per day.
-        jCP1 = GCP(ix, iy, 5) * usub * (1 - Math.Exp(-kMSOM / 365))
-        ' TrailAvgWlvl above 0 means water stands in the MUCK layer. FracHum is the flooded share
+        MSOMCdecomp = GCP(ix, iy, 5) * TfactMSOM * (1 - Math.Exp(-kMSOM / 365))
+        ' TrailAvgWlvl above 0 means water stands in the MUCK layer. MUCKAnFrac is the flooded share
         ' of its thickness, and decay is blended toward MuckAnmod. Example: half flooded with
         ' MuckAnmod 0.2 gives 0.5 × 0.2 + 0.5 = 0.6 of the aerobic rate.
         If TrailAvgWlvl > 0 Then  'anaerobic effect on MUCK decay when flooded
-            FracHum = TrailAvgWlvl / MUCKvertdim(1)
-            If FracHum > 1 Then FracHum = 1
-            jC21 *= FracHum * MuckAnmod + (1 - FracHum)
+            MUCKAnFrac = TrailAvgWlvl / MUCKvertdim(1)
+            If MUCKAnFrac > 1 Then MUCKAnFrac = 1
+            MUCKCdecomp *= MUCKAnFrac * MuckAnmod + (1 - MUCKAnFrac)
         End If
         ' MSOM gets the full anaerobic factor once water reaches the MUCK/MSOM boundary at 0, and
-        ' none below MSOMdepth. Example: a trailing level of -0.15 gives Fwater = 1 - (-0.15 /
+        ' none below MSOMdepth. Example: a trailing level of -0.15 gives MSOMAnFrac = 1 - (-0.15 /
         ' -0.3) = 0.5.
         If TrailAvgWlvl >= 0 Then
-            Fwater = 1 'Apply complete anaerobic effect to C & N flux in MSOM soil layer.
+            MSOMAnFrac = 1 'Apply complete anaerobic effect to C & N flux in MSOM soil layer.
         Else
             If TrailAvgWlvl > MSOMvertdim(2) Then
-                Fwater = 1 - (TrailAvgWlvl / MSOMvertdim(2))
+                MSOMAnFrac = 1 - (TrailAvgWlvl / MSOMvertdim(2))
             Else
-                Fwater = 0
+                MSOMAnFrac = 0
             End If
         End If
-        jCP1 *= Fwater * MSOMAnmod + (1 - Fwater)
+        MSOMCdecomp *= MSOMAnFrac * MSOMAnmod + (1 - MSOMAnFrac)
         ' MUCK and MSOM lose N at their current pool C:N, so decay does not change either pool's
         ' ratio.
-        If GCP(ix, iy, 9) > 0 Then jN21 = jC21 * GCP(ix, iy, 10) / GCP(ix, iy, 9) Else jN21 = 0
-        If GCP(ix, iy, 5) > 0 Then jNP1 = jCP1 * GCP(ix, iy, 6) / GCP(ix, iy, 5) Else jNP1 = 0
+        If GCP(ix, iy, 9) > 0 Then MUCKNmin = MUCKCdecomp * GCP(ix, iy, 10) / GCP(ix, iy, 9) Else MUCKNmin = 0
+        If GCP(ix, iy, 5) > 0 Then MSOMNmin = MSOMCdecomp * GCP(ix, iy, 6) / GCP(ix, iy, 5) Else MSOMNmin = 0
 
         'Litter decay rate from the past year's litterfall, set the day before the growing season.
         If iday = GSstart - 1 Then
@@ -3067,19 +3067,19 @@ Module MondrianMod1
                 kL(ix, iy) = kLit(1)
             End If
         End If
-        ' AGL decay uses the surface temperature; BGL decay uses the sub-surface temperature. Both
+        ' AGL decay uses the AGL temperature; BGL decay uses the BGL temperature. Both
         ' use the cell's single kL.
-        AGLqaD = GCP(ix, iy, 1) * umtodayAir * (1 - Math.Exp(-kL(ix, iy) / 365)) 'AGL decay
-        BGLqaD = GCP(ix, iy, 7) * umtodayWater * (1 - Math.Exp(-kL(ix, iy) / 365))  'BGL decay
+        AGLqaD = GCP(ix, iy, 1) * TfactAGL * (1 - Math.Exp(-kL(ix, iy) / 365)) 'AGL decay
+        BGLqaD = GCP(ix, iy, 7) * TfactBGL * (1 - Math.Exp(-kL(ix, iy) / 365))  'BGL decay
 
         'Anaerobic effect on AGL litter decomp
         If TrailAvgWlvl > AGLvertdim(2) Then
             ' The decay withheld by flooding is not respired; CLitLossD and its N move from
             ' surface litter into MUCK further down. Example: AGLqaD 1, fully flooded, LitAnmod
             ' 0.3 respires 0.3 and sends 0.7 to MUCK.
-            FracHumLit = (TrailAvgWlvl - AGLvertdim(2)) / (AGLvertdim(1) - AGLvertdim(2))
-            If FracHumLit > 1 Then FracHumLit = 1
-            AGLqaA = AGLqaD * (FracHumLit * LitAnmod + (1 - FracHumLit))
+            AGLAnFrac = (TrailAvgWlvl - AGLvertdim(2)) / (AGLvertdim(1) - AGLvertdim(2))
+            If AGLAnFrac > 1 Then AGLAnFrac = 1
+            AGLqaA = AGLqaD * (AGLAnFrac * LitAnmod + (1 - AGLAnFrac))
             CLitLossD = AGLqaD - AGLqaA
             NLitLossD = CLitLossD * GCP(ix, iy, 2) / GCP(ix, iy, 1)
         Else
@@ -3087,13 +3087,13 @@ Module MondrianMod1
         End If
         'Anaerobic effect on BGL litter decomp
         If TrailAvgWlvl > BGLvertdim(2) Then
-            FracHumBGL = (TrailAvgWlvl - BGLvertdim(2)) / (BGLvertdim(1) - BGLvertdim(2))
-            If FracHumBGL > 1 Then FracHumBGL = 1
-            BGLqaA = BGLqaD * (FracHumBGL * LitAnmod + (1 - FracHumBGL))
-            ' For BG litter, the withheld decay is split by Fup. The part above 0 goes to MUCK
+            BGLAnFrac = (TrailAvgWlvl - BGLvertdim(2)) / (BGLvertdim(1) - BGLvertdim(2))
+            If BGLAnFrac > 1 Then BGLAnFrac = 1
+            BGLqaA = BGLqaD * (BGLAnFrac * LitAnmod + (1 - BGLAnFrac))
+            ' For BG litter, the withheld decay is split by BGLAboveProp. The part above 0 goes to MUCK
             ' (AGLmf) and the part below goes to MSOM (BGLmf).
-            AGLmf = Fup * (BGLqaD - BGLqaA)
-            BGLmf = (1 - Fup) * (BGLqaD - BGLqaA)
+            AGLmf = BGLAboveProp * (BGLqaD - BGLqaA)
+            BGLmf = (1 - BGLAboveProp) * (BGLqaD - BGLqaA)
             NAGmf = AGLmf * GCP(ix, iy, 8) / GCP(ix, iy, 7)
             NBGmf = BGLmf * GCP(ix, iy, 8) / GCP(ix, iy, 7)
         Else
@@ -3116,10 +3116,10 @@ Module MondrianMod1
             NconP = 0
         End If
         If GCP(ix, iy, 7) / GCP(ix, iy, 8) <= HumifCNrat Then
-            ' BG litter humification is split by Fup: the part above 0 goes to MUCK (CconL) and
+            ' BG litter humification is split by BGLAboveProp: the part above 0 goes to MUCK (CconL) and
             ' the part below to MSOM (CconM).
-            CconL = BGLqaA * GCPhumProp * Fup
-            CconM = BGLqaA * GCPhumProp * (1 - Fup)
+            CconL = BGLqaA * GCPhumProp * BGLAboveProp
+            CconM = BGLqaA * GCPhumProp * (1 - BGLAboveProp)
             NconL = CconL / HumifCNrat
             NconM = CconM / HumifCNrat
         Else
@@ -3189,21 +3189,21 @@ Module MondrianMod1
 
 
         Try
-            GCP(ix, iy, 6) = GCP(ix, iy, 6) - jNP1 + NconM + NBGmf + NBioturb
+            GCP(ix, iy, 6) = GCP(ix, iy, 6) - MSOMNmin + NconM + NBGmf + NBioturb
         Catch ex As Exception
             ErrCount = ErrCount + 1
             ErrLast = 42
         End Try
 
         ' All mineralized N from MUCK, MSOM and both litter pools enters this cell's NH4 pool.
-        GCP(ix, iy, 3) = GCP(ix, iy, 3) + jN21 + jNP1 + ExcessL + ExcessM 'mineralized N to NH4
+        GCP(ix, iy, 3) = GCP(ix, iy, 3) + MUCKNmin + MSOMNmin + ExcessL + ExcessM 'mineralized N to NH4
         ' MSOM gains BG-litter humus, the BGL flood share and bioturbated MUCK. MUCK gains surface
         ' and upper BG humus plus the flood shares.
-        GCP(ix, iy, 5) = GCP(ix, iy, 5) - jCP1 + CconM + BGLmf + CBioturb
-        GCP(ix, iy, 9) = GCP(ix, iy, 9) - jC21 + CconP + CconL + CLitLossD + AGLmf - CBioturb
+        GCP(ix, iy, 5) = GCP(ix, iy, 5) - MSOMCdecomp + CconM + BGLmf + CBioturb
+        GCP(ix, iy, 9) = GCP(ix, iy, 9) - MUCKCdecomp + CconP + CconL + CLitLossD + AGLmf - CBioturb
 
         Try
-            GCP(ix, iy, 10) = GCP(ix, iy, 10) - jN21 + NconP + NLitLossD + NconL + NAGmf - NBioturb
+            GCP(ix, iy, 10) = GCP(ix, iy, 10) - MUCKNmin + NconP + NLitLossD + NconL + NAGmf - NBioturb
         Catch ex As Exception
             ErrCount = ErrCount + 1
             ErrLast = 43
@@ -3225,12 +3225,12 @@ Module MondrianMod1
         End If
 
         Dim Nitrif As Single
-        ' No nitrification when the deep temperature is below 0. The daily amount is capped at the
+        ' No nitrification when the MUCK temperature is below 0. The daily amount is capped at the
         ' NH4 pool, which NitrifParm's clamp to 0..1 normally ensures anyway.
-        If Tdeep < 0 Then
+        If TMUCK < 0 Then
             Nitrif = 0
         Else
-            Nitrif = udeep * FracO2 * NitrifParm * GCP(ix, iy, 3)
+            Nitrif = TfactMUCK * FracO2 * NitrifParm * GCP(ix, iy, 3)
         End If
 
         If Nitrif > GCP(ix, iy, 3) Then Nitrif = GCP(ix, iy, 3)
@@ -3253,11 +3253,11 @@ Module MondrianMod1
         Dim NactiveAnaer As Single
         ' Today's decay C per unit area is compared with the daily share of HetRespBench. Example:
         ' HetRespBench 365 and 0.5 C decayed per unit area give a factor of 0.5.
-        NactiveAnaer = (jC21 + jCP1 + BGLqaA) / s ^ 2 / (HetRespBench / 365)
+        NactiveAnaer = (MUCKCdecomp + MSOMCdecomp + BGLqaA) / s ^ 2 / (HetRespBench / 365)
         Dim NDtr As Single
-        ' No denitrification below 4 degrees deep temperature. Denitrified N leaves the system,
+        ' No denitrification below 4 degrees MUCK temperature. Denitrified N leaves the system,
         ' and DetritalDyn debits it from EcosNinout.
-        If Tdeep < 4 Then
+        If TMUCK < 4 Then
             NDtr = 0
         Else
             'DntrParm is the only denitrification calib param in model.
@@ -3268,23 +3268,23 @@ Module MondrianMod1
         ' The range checks in GCPEcheck run before the daily tallies, so small negative pools are
         ' zeroed but the tallies still use the unclamped fluxes.
         GCPEcheck(ix, iy)
-        If FracHumLit < 0 Or FracHumLit > 1 Then
+        If AGLAnFrac < 0 Or AGLAnFrac > 1 Then
             ErrCount = ErrCount + 1
             ErrLast = 19
         End If
-        If FracHumBGL < 0 Or FracHumBGL > 1 Then
+        If BGLAnFrac < 0 Or BGLAnFrac > 1 Then
             ErrCount = ErrCount + 1
             ErrLast = 19
         End If
-        If FracHum < 0 Or FracHum > 1 Then
+        If MUCKAnFrac < 0 Or MUCKAnFrac > 1 Then
             ErrCount = ErrCount + 1
             ErrLast = 19
         End If
-        If Fwater < 0 Or Fwater > 1 Then
+        If MSOMAnFrac < 0 Or MSOMAnFrac > 1 Then
             ErrCount = ErrCount + 1
             ErrLast = 19
         End If
-        If AGLqaA < 0 Or BGLqaA < 0 Or jCP1 < 0 Or jC21 < 0 Then
+        If AGLqaA < 0 Or BGLqaA < 0 Or MSOMCdecomp < 0 Or MUCKCdecomp < 0 Then
             ErrCount = ErrCount + 1
             ErrLast = 19
         End If
@@ -3303,15 +3303,15 @@ Module MondrianMod1
 
         'add daily tallies to ecosystem-wide bulk vars:
         LitNminGCPDay += (ExcessL + ExcessM) / GridArea
-        MSOMNminGCPDay += jNP1 / GridArea
-        MUCKNminGCPDay += jN21 / GridArea
+        MSOMNminGCPDay += MSOMNmin / GridArea
+        MUCKNminGCPDay += MUCKNmin / GridArea
         NitrifDay += Nitrif / GridArea
         NDntrDay += NDtr / GridArea
         CtoMSOMDay += CconM / GridArea
         CtoMUCKDay += (CconP + CconL) / GridArea
         ' Heterotrophic respiration counts only the decayed amounts. Humified C and flood-withheld
         ' C stay in the system.
-        CHetRespDay += (jC21 + jCP1 + AGLqaA + BGLqaA) / GridArea
+        CHetRespDay += (MUCKCdecomp + MSOMCdecomp + AGLqaA + BGLqaA) / GridArea
 
     End Sub
 
